@@ -495,6 +495,9 @@ Partial Public Class frmArchive
                     ' chosen.
                     tbMain.Buttons(6).Visible = False
                     tbMain.Buttons(7).Visible = False
+                    ' Indexes 0 and 1 are Locate Folder and Advance Search, the two archive searches.
+                    tbMain.Buttons(0).Visible = True
+                    tbMain.Buttons(1).Visible = True
                     tbMain.Height = 60
                 Else
                     lblDirections.Text = "No patient folders found to archive, try again"

@@ -21,7 +21,7 @@ Partial Public Class frmArchive
 
             cmd.CommandText = "select * from FOLDER where FLD_ID=?"
             rs = cmd.Execute
-            strFolderLoc = rs.Fields("LOCATION").Value
+            strFolderLoc = StrNull(rs.Fields("LOCATION").Value)
 
             ' Each query gets a fresh Command because parameters pile up on a reused one. The
             ' FLD_ID parameter from the first query would otherwise be bound to the first ? of the
@@ -36,7 +36,7 @@ Partial Public Class frmArchive
             rs = cmd.Execute
 
             'Calculate paths
-            Dim strDocLoc As String = rs.Fields("LOCATION").Value
+            Dim strDocLoc As String = StrNull(rs.Fields("LOCATION").Value)
             Dim strFromPath As String
             Dim strToPath As String
             strToPath = PathTo
