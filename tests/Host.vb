@@ -69,7 +69,7 @@ Friend Class Host
         Doc(Id, "PDF", "LETTER", "letter.pdf")
         IO.File.WriteAllText(Files & "letter.pdf", New String("x"c, 2048))
         Doc(Id, "MED", "MED01", "")
-        Add("MED01", "FLD_ID", Id, "DOC_ID", Id & "MED", "DOSE", 12.5D, "GIVEN", #1/2/2021 10:30:00 AM#, "TIMES", 3)
+        Add("MED01", "FLD_ID", Id, "DOC_ID", Id & "MED", "DOSE", 12D, "GIVEN", #1/2/2021 10:30:00 AM#, "TIMES", 3)
         Doc(Id, "REF", "REFER01", "")
         Add("REFER01", "DOC_ID", Id & "REF", "FLD_ID", Id, "NOTE", "Referred to [clinic]?" & vbCrLf & "Yes; today")
         Doc(Id, "CON", "CONS01", "")
@@ -125,7 +125,7 @@ Friend Class Host
     ''' What Main does after the licence check: the started host, the paths it read, the sign-in,
     ''' the ARCHIVE right and the Archive window.
     ''' </summary>
-    Public Function SignIn(ByVal User As String) As frmArchive
+    Public Function SignIn(ByVal User As String, Optional ByVal Refused As Boolean = False) As frmArchive
         g_ManagerApplication = New Manager(Dir)
         g_ManagerApplication.Start(Dir)
         DBPath = Db
@@ -134,6 +134,7 @@ Friend Class Host
                                           f.tbUser.Text = User
                                           f.btnOK.PerformClick()
                                       End Sub)
+        If Refused Then UI.ExpectMessage()
         Dim OLogin As New frmManagerLogin
         If OLogin.ShowDialog = DialogResult.OK Then
             If g_ManagerApplication.SecurityManager.User.HasRight("ARCHIVE") Then
@@ -148,7 +149,9 @@ Friend Class Host
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
-        If frArchive IsNot Nothing AndAlso Not frArchive.IsDisposed Then frArchive.Dispose()
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+            f.Dispose()
+        Next
         frArchive = Nothing
         Try
             IO.Directory.Delete(Dir, True)

@@ -40,13 +40,20 @@ Public Class JobTests
 
     <Fact>
     Public Sub Start_EndsOnTheLicenceRestriction()
-        UI.Begin()
-        UI.ExpectMessage()
-        UI.ExpectMessage()
-        mdlMain.Main()
-        UI.Finish()
-        Assert.Equal("database\", DBPath)
-        Assert.Equal("documents\", DocPath)
+        ' Under the test host the program's folder is the host's: settings.ini goes there for the run.
+        Dim Settings As String = IO.Path.Combine(Application.StartupPath, "settings.ini")
+        IO.File.WriteAllText(Settings, "[Locations]" & vbLf & "DatabasePath=/tmp/hostdb" & vbLf & "DocumentPath=/tmp/hostdocs\" & vbLf)
+        Try
+            UI.Begin()
+            UI.ExpectMessage()
+            UI.ExpectMessage()
+            mdlMain.Main()
+            UI.Finish()
+        Finally
+            IO.File.Delete(Settings)
+        End Try
+        Assert.Equal("/tmp/hostdb\", DBPath)
+        Assert.Equal("/tmp/hostdocs\", DocPath)
         Assert.Contains("KEYLIB", UI.Messages(0))
         Assert.Equal("Your version of software is running with restrictions", UI.Messages(1))
     End Sub
@@ -59,8 +66,7 @@ Public Class JobTests
             Assert.True(f.Visible)
             Assert.Equal("admin", CType(g_ManagerApplication.SecurityManager.User, SONETManager.SOUser).Usr_nm)
             f.Close()
-            UI.ExpectMessage()
-            Assert.Null(h.SignIn("clerk"))
+            Assert.Null(h.SignIn("clerk", Refused:=True))
             Assert.Equal("You do not have enought rights to archive", UI.Messages.Last)
             UI.Expect(Of SONETManager.frmManagerLogin)(Sub(d)
                                                            d.tbUser.Text = "nobody"
@@ -198,9 +204,19 @@ Public Class JobTests
         End Using
     End Sub
 
-    Friend Shared Function Restore(ByVal f As frmArchive) As String
+    ''' <summary>
+    ''' Restores the selected folders, giving the volume's new place when it has moved, and gives the
+    ''' text of the log that was shown.
+    ''' </summary>
+    Friend Shared Function Restore(ByVal f As frmArchive, Optional ByVal MovedTo As String = Nothing) As String
         Dim Log As String = ""
         UI.Expect(Of frmFldList)(Sub(d) d.btnOK.PerformClick())
+        If MovedTo IsNot Nothing Then
+            UI.Expect(Of frmPathAdv)(Sub(p)
+                                         p.tbPath.Text = MovedTo
+                                         p.btnOK.PerformClick()
+                                     End Sub)
+        End If
         UI.Expect(Of frmLog)(Sub(l)
                                  Log = l.RT.Text
                                  l.Close()

@@ -98,7 +98,7 @@ Public Class RuleTests
             Search.Condition(s, 0, "Dose", "More", "abc")
             UI.ExpectMessage()
             s.tbValue.Text = "1-1"
-            s.ValidateChildren()
+            Search.Leave(s)
             Search.Condition(s, 1, "Given", "Less", "soon")
             Assert.Equal({"Wrong type the value must be Numeric", "Wrong type the value must be Date"}, UI.Messages)
             UI.Finish()
@@ -114,7 +114,7 @@ Public Class RuleTests
             JobTests.Archive(h, f, "Second", "F2")
             Dim Moved As String = h.Dir & "/moved"
             IO.Directory.Move(JobTests.Volume(h, "First"), Moved)
-            IO.File.Delete(IO.Directory.GetFiles(h.Docs & "logs")(0))
+            IO.File.Delete(h.Docs & "logs/" & Host.Rows(h.Db, "select * from ARCVOL where DESCRIPT='First'", "LOGPATH").Single)
             UI.Click(f.tbMain, f.tbbRestore)
             UI.Click(f.tbMain, f.tbbLog)
             f.tvVols.SelectedNode = f.tvVols.Nodes(0)
@@ -125,11 +125,7 @@ Public Class RuleTests
             f.tvVols.SelectedNode = First
             Assert.Equal({"F1"}, Listed(f))
             f.lvFldsDocs.Items(0).Selected = True
-            UI.Expect(Of frmPathAdv)(Sub(p)
-                                         p.tbPath.Text = Moved
-                                         p.btnOK.PerformClick()
-                                     End Sub)
-            JobTests.Restore(f)
+            JobTests.Restore(f, Moved)
             UI.Finish()
             Assert.Equal({"F1"}, Host.Rows(h.Db, "select * from FOLDER", "FLD_ID"))
             Assert.Equal("image F1", IO.File.ReadAllText(h.Docs & "F1DIR/scan.jpg"))

@@ -19,8 +19,17 @@ Friend Module Search
         For c As Integer = 0 To Column - 1
             x += s.lvFields.Columns(c).Width
         Next
+        s.lvFields.Focus()
         Application.DoEvents()
         Raise(s.lvFields, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, x, s.lvFields.Items(Row).Bounds.Top + 2, 0))
+    End Sub
+
+    ''' <summary>
+    ''' The user leaves the value cell for the grid, which checks the value.
+    ''' </summary>
+    Public Sub Leave(ByVal s As SearchForm)
+        s.lvFields.Focus()
+        Application.DoEvents()
     End Sub
 
     Public Sub Table(ByVal s As SearchForm, ByVal Name As String)
@@ -34,6 +43,6 @@ Friend Module Search
         Pick(s.cbCond, Cond)
         ClickCell(s, Row, 2)
         s.tbValue.Text = Value
-        s.ValidateChildren()
+        Leave(s)
     End Sub
 End Module

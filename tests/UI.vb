@@ -10,11 +10,13 @@ Friend Module UI
     Private ReadOnly Steps As New Queue(Of KeyValuePair(Of Type, Action(Of Form)))
     Private WithEvents Pump As Timer
     Private Idle As Date
+    Private Pending As Boolean
 
     Public Sub Begin()
         Messages.Clear()
         Unexpected.Clear()
         Steps.Clear()
+        Pending = False
         Pump = New Timer With {.Interval = 50}
         Idle = Date.Now
         Pump.Start()
@@ -52,11 +54,18 @@ Friend Module UI
         For Each f As Form In Application.OpenForms
             If f.Visible AndAlso f.Modal Then Open.Add(f)
         Next
-        If Open.Count = 0 Then Return
+        If Open.Count = 0 OrElse Pending Then Return
         Dim Top As Form = Open(Open.Count - 1)
         If Steps.Count > 0 AndAlso Steps.Peek.Key Is Top.GetType Then
             If Top.GetType Is MessageBoxType Then Messages.Add(Text(Top))
-            Steps.Dequeue().Value.Invoke(Top)
+            ' Run after this tick ends: the timer does not tick again while a tick runs, and the
+            ' step may open the next modal window.
+            Dim Act As Action(Of Form) = Steps.Dequeue().Value
+            Pending = True
+            Top.BeginInvoke(New MethodInvoker(Sub()
+                                                  Pending = False
+                                                  Act(Top)
+                                              End Sub))
             Idle = Date.Now
         ElseIf (Date.Now - Idle).TotalSeconds > 15 Then
             Unexpected.Add(Text(Top))
