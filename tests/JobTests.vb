@@ -150,6 +150,9 @@ Public Class JobTests
         Using h As New Host
             UI.Begin()
             Dim f As frmArchive = h.SignIn("admin")
+            UI.Expect(Of frmFilter)(Sub(d) d.btnOK.PerformClick())
+            UI.Click(f.tbMain, f.tbbArchive)
+            Assert.True(f.tbbA.Visible)
             UI.Click(f.tbMain, f.tbbA)
             Dim s As SearchForm = Application.OpenForms.OfType(Of SearchForm).Single
             Search.Table(s, "Medications")
