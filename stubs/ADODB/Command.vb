@@ -40,11 +40,26 @@ Namespace ADODB
     End Class
 
     Public Class Parameters
-        Private ReadOnly mItems As New List(Of Parameter)
+        Inherits NamedItems(Of Parameter)
 
         Public Sub Append(ByVal Item As Parameter)
             mItems.Add(Item)
         End Sub
+
+        Protected Overrides Function ItemName(ByVal Item As Parameter) As String
+            Return Item.Name
+        End Function
+    End Class
+
+    ''' <summary>
+    ''' A collection read by name (any letter case) or by ordinal, as Parameters and Fields are.
+    ''' </summary>
+    Public MustInherit Class NamedItems(Of T)
+        Implements IEnumerable
+
+        Protected ReadOnly mItems As New List(Of T)
+
+        Protected MustOverride Function ItemName(ByVal Item As T) As String
 
         Public ReadOnly Property Count As Integer
             Get
@@ -52,18 +67,21 @@ Namespace ADODB
             End Get
         End Property
 
-        ''' <summary>By name (any letter case) or by ordinal.</summary>
-        Default Public ReadOnly Property Item(ByVal Index As Object) As Parameter
+        Default Public ReadOnly Property Item(ByVal Index As Object) As T
             Get
                 If TypeOf Index Is String Then
-                    For Each p As Parameter In mItems
-                        If String.Equals(p.Name, CStr(Index), StringComparison.OrdinalIgnoreCase) Then Return p
+                    For Each i As T In mItems
+                        If String.Equals(ItemName(i), CStr(Index), StringComparison.OrdinalIgnoreCase) Then Return i
                     Next
                     Throw New ArgumentException("Item cannot be found in the collection corresponding to the requested name or ordinal.")
                 End If
                 Return mItems(CInt(Index))
             End Get
         End Property
+
+        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
+            Return mItems.GetEnumerator()
+        End Function
     End Class
 
 End Namespace

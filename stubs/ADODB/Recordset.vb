@@ -142,35 +142,14 @@ Namespace ADODB
     End Class
 
     Public Class Fields
-        Implements IEnumerable
-
-        Private ReadOnly mItems As New List(Of Field)
+        Inherits NamedItems(Of Field)
 
         Friend Sub Add(ByVal f As Field)
             mItems.Add(f)
         End Sub
 
-        Public ReadOnly Property Count As Integer
-            Get
-                Return mItems.Count
-            End Get
-        End Property
-
-        ''' <summary>By name (any letter case) or by ordinal.</summary>
-        Default Public ReadOnly Property Item(ByVal Index As Object) As Field
-            Get
-                If TypeOf Index Is String Then
-                    For Each f As Field In mItems
-                        If String.Equals(f.Name, CStr(Index), StringComparison.OrdinalIgnoreCase) Then Return f
-                    Next
-                    Throw New ArgumentException("Item cannot be found in the collection corresponding to the requested name or ordinal.")
-                End If
-                Return mItems(CInt(Index))
-            End Get
-        End Property
-
-        Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
-            Return mItems.GetEnumerator()
+        Protected Overrides Function ItemName(ByVal Item As Field) As String
+            Return Item.Name
         End Function
     End Class
 
