@@ -193,8 +193,13 @@ Public Class JobTests
             Dim f As frmArchive = h.SignIn("admin")
             Archive(h, f, "Yearly", "F1")
             UI.Click(f.tbMain, f.tbbRestore)
+            ' Only a folder that holds an archive is taken; the tree marks the archives below.
             UI.Expect(Of frmPathAdv)(Sub(p)
-                                         p.tbPath.Text = Volume(h, "Yearly")
+                                         p.tbPath.Text = h.Dest
+                                         Assert.False(p.btnOK.Enabled)
+                                         Dim Disk As TreeNode = p.tvDir.Nodes(0).Nodes(0).Nodes(0).Nodes(0)
+                                         Assert.Equal({"Disk0001", "1"}, {Disk.Text, CStr(Disk.ImageIndex)})
+                                         p.tvDir.SelectedNode = Disk
                                          p.btnOK.PerformClick()
                                      End Sub)
             UI.Click(f.tbMain, f.tbbList)

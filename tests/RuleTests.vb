@@ -157,12 +157,6 @@ Public Class RuleTests
             UI.ExpectMessage()
             f.btnOK.PerformClick()
             Assert.Equal("Folder is empty or partially corrupted", UI.Messages.Last)
-            UI.Expect(Of frmPathAdv)(Sub(p)
-                                         p.tbPath.Text = h.Dest
-                                         Assert.False(p.btnOK.Enabled)
-                                         p.btnCancel.PerformClick()
-                                     End Sub)
-            UI.Click(f.tbMain, f.tbbList)
             UI.Finish()
         End Using
     End Sub
