@@ -48,6 +48,24 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub FolderList_SortsByAColumn_AndSelectsAllWithCtrlA()
+        Using h As New Host
+            UI.Begin()
+            Dim f As frmArchive = h.SignIn("admin")
+            UI.Expect(Of frmFilter)(Sub(d) d.btnOK.PerformClick())
+            UI.Click(f.tbMain, f.tbbArchive)
+            UI.Raise(f.lvFldsDocs, "OnColumnClick", New ColumnClickEventArgs(0))
+            Assert.Equal("Brown Anna", f.lvFldsDocs.Items(0).Text)
+            UI.Raise(f.lvFldsDocs, "OnColumnClick", New ColumnClickEventArgs(0))
+            Assert.Equal("Smith John", f.lvFldsDocs.Items(0).Text)
+            UI.Raise(f.lvFldsDocs, "OnKeyUp", New KeyEventArgs(Keys.Control Or Keys.A))
+            Assert.Equal(2, f.lvFldsDocs.SelectedItems.Count)
+            Assert.True(f.btnOK.Enabled)
+            UI.Finish()
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Warning_RefusesTooSmallMediaTooLittleSpaceAndAnExistingArchive()
         Using h As New Host
             Using File As IO.FileStream = IO.File.OpenWrite(h.Docs & "F1DIR/letter.pdf")

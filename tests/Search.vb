@@ -1,17 +1,11 @@
-Imports System.Reflection
-
 ' Fills the advanced search grid as a user does: a table chosen in the list, then for a row a
 ' click on each cell, the field and condition picked from their lists and the value typed.
 Friend Module Search
-    Private Sub Raise(ByVal Target As Control, ByVal Method As String, ByVal e As EventArgs)
-        Target.GetType.GetMethod(Method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Type() {e.GetType}, Nothing).Invoke(Target, New Object() {e})
-    End Sub
-
     Private Sub Pick(ByVal cb As ComboBox, ByVal LongName As String)
         For i As Integer = 0 To cb.Items.Count - 1
             If CType(cb.Items(i), ListValue).LongName = LongName Then cb.SelectedIndex = i
         Next
-        Raise(cb, "OnSelectionChangeCommitted", EventArgs.Empty)
+        UI.Raise(cb, "OnSelectionChangeCommitted", EventArgs.Empty)
     End Sub
 
     Private Sub ClickCell(ByVal s As SearchForm, ByVal Row As Integer, ByVal Column As Integer)
@@ -21,7 +15,7 @@ Friend Module Search
         Next
         s.lvFields.Focus()
         Application.DoEvents()
-        Raise(s.lvFields, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, x, s.lvFields.Items(Row).Bounds.Top + 2, 0))
+        UI.Raise(s.lvFields, "OnMouseUp", New MouseEventArgs(MouseButtons.Left, 1, x, s.lvFields.Items(Row).Bounds.Top + 2, 0))
     End Sub
 
     ''' <summary>

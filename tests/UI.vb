@@ -97,9 +97,16 @@ Friend Module UI
     End Sub
 
     ''' <summary>
-    ''' A click on a toolbar button, raised through the toolbar as the mouse would.
+    ''' Raises an event of a control through its own On... method, as Windows would on input.
+    ''' </summary>
+    Public Sub Raise(ByVal Target As Control, ByVal Method As String, ByVal e As EventArgs)
+        Target.GetType.GetMethod(Method, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Type() {e.GetType}, Nothing).Invoke(Target, New Object() {e})
+    End Sub
+
+    ''' <summary>
+    ''' A click on a toolbar button.
     ''' </summary>
     Public Sub Click(ByVal Bar As ToolBar, ByVal Button As ToolBarButton)
-        GetType(ToolBar).GetMethod("OnButtonClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(Bar, New Object() {New ToolBarButtonClickEventArgs(Button)})
+        Raise(Bar, "OnButtonClick", New ToolBarButtonClickEventArgs(Button))
     End Sub
 End Module
