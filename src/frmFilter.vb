@@ -30,7 +30,8 @@ Public Class frmFilter
             cmd.CommandText = "select " & Column & " from FOLDER group by " & Column
             rs = cmd.Execute
             While Not rs.EOF
-                If StrNull(rs.Fields(Column).Value) <> "" Then cb.Items.Add(New ListItem(StrNull(rs.Fields(Column).Value), StrNull(rs.Fields(Column).Value)))
+                Dim Value As String = StrNull(rs.Fields(Column).Value)
+                If Value <> "" Then cb.Items.Add(New ListItem(Value, Value))
                 rs.MoveNext()
             End While
         Catch ex As Exception
