@@ -362,6 +362,7 @@ Public Class SearchForm
     ''' This runs only after Validating did not cancel, so only checked text reaches the cell.
     ''' </summary>
     Private Sub tbValue_Validated(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbValue.Validated
+        If Not tbValue.Visible Then Exit Sub
         lvSelFildItem.SubItems(Column).Text = tbValue.Text
 
         tbValue.Text = String.Empty
@@ -535,6 +536,7 @@ Public Class SearchForm
 
     '-----------------------Validating values--------------------------
     Private Sub tbValue_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbValue.Validating
+        If Not tbValue.Visible Then Exit Sub
         ' The value editor is only opened for rows with a Tag, so lst is set here.
         Dim lst As ListValue = CType(lvSelFildItem.Tag, ListValue), lRes As Boolean = lvValidate(tbValue.Text, lst.Type)
 
@@ -622,6 +624,7 @@ Public Class SearchForm
     End Sub
 
     Private Sub cbbValue_Validated(ByVal sender As Object, ByVal e As EventArgs) Handles cbbValue.Validated
+        If Not cbbValue.Visible Then Exit Sub
         lvSelFildItem.SubItems(Column).Text = cbbValue.Text
 
         cbbValue.Text = String.Empty
@@ -629,6 +632,7 @@ Public Class SearchForm
     End Sub
 
     Private Sub cbbValue_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles cbbValue.Validating
+        If Not cbbValue.Visible Then Exit Sub
         ' For boolean fields lvValidate falls to Case Else and returns True, so this check never
         ' cancels.
         Dim lst As ListValue = CType(lvSelFildItem.Tag, ListValue), lRes As Boolean = lvValidate(cbbValue.Text, lst.Type)

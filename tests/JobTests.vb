@@ -155,11 +155,19 @@ Public Class JobTests
             Assert.True(f.tbbA.Visible)
             UI.Click(f.tbMain, f.tbbA)
             Dim s As SearchForm = Application.OpenForms.OfType(Of SearchForm).Single
+            ' The close box, right after the window opens and again after a search.
+            s.Close()
+            Assert.True(s.IsDisposed)
+            UI.Click(f.tbMain, f.tbbA)
+            s = Application.OpenForms.OfType(Of SearchForm).Single
             Search.Table(s, "Medications")
             Search.Condition(s, 0, "Folder", "Contains", "F1")
-            Search.Condition(s, 1, "Dose", "Equal", "12")
-            Search.Condition(s, 2, "Given", "More", "1/1/2021")
+            Search.Condition(s, 1, "Given", "More", "1/1/2021")
+            Search.Condition(s, 2, "Dose", "Equal", "12")
             s.btnSearch.PerformClick()
+            s.Close()
+            Assert.True(s.IsDisposed)
+            Assert.True(f.Visible)
             UI.Finish()
             Assert.Equal({"F1"}, f.lvFldsDocs.Items.Cast(Of ListViewItem).Select(Function(i) i.Name))
             Assert.Equal("Smith John", f.lvFldsDocs.Items(0).Text)
