@@ -8,7 +8,6 @@ Public Class JobTests
     ''' and gives the text of the log that was shown.
     ''' </summary>
     Friend Shared Function Archive(ByVal h As Host, ByVal f As frmArchive, ByVal Name As String, ByVal ParamArray Ids As String()) As String
-        Dim Log As String = ""
         UI.Expect(Of frmFilter)(Sub(d)
                                     d.cbAll.Checked = True
                                     d.btnOK.PerformClick()
@@ -23,6 +22,14 @@ Public Class JobTests
                                      w.btnOK.PerformClick()
                                  End Sub)
         If Not IO.Directory.Exists(h.Dest) Then UI.ExpectMessage(DialogResult.Yes)
+        Return Confirm(f)
+    End Function
+
+    ''' <summary>
+    ''' Starts the chosen job with OK and gives the text of the log that it shows.
+    ''' </summary>
+    Private Shared Function Confirm(ByVal f As frmArchive) As String
+        Dim Log As String = ""
         UI.Expect(Of frmLog)(Sub(l)
                                  Log = l.RT.Text
                                  l.Close()
@@ -225,7 +232,6 @@ Public Class JobTests
     ''' text of the log that was shown.
     ''' </summary>
     Friend Shared Function Restore(ByVal f As frmArchive, Optional ByVal MovedTo As String = Nothing) As String
-        Dim Log As String = ""
         UI.Expect(Of frmFldList)(Sub(d) d.btnOK.PerformClick())
         If MovedTo IsNot Nothing Then
             UI.Expect(Of frmPathAdv)(Sub(p)
@@ -233,12 +239,7 @@ Public Class JobTests
                                          p.btnOK.PerformClick()
                                      End Sub)
         End If
-        UI.Expect(Of frmLog)(Sub(l)
-                                 Log = l.RT.Text
-                                 l.Close()
-                             End Sub)
-        f.btnOK.PerformClick()
-        Return Log
+        Return Confirm(f)
     End Function
 
     Private Shared Sub Restored(ByVal h As Host)
