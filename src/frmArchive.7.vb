@@ -22,6 +22,7 @@ Partial Public Class frmArchive
             RecordSetTo.Update()
             Log.AppendText("FORM:" & StrNull(rcFrom.Fields("DESCRIPT").Value) & " successfully copied" & vbCrLf)
         End If
+        Return True
     End Function
     Public Function CopyImgDoc(ByVal Source As String, ByVal Target As String, ByRef Log As RichTextBox) As Boolean
         Dim thumbSource As String
