@@ -36,7 +36,12 @@ Partial Public Class frmArchive
                     Case ""
                         cmd.CommandText = "select * from folder where fld_id in ('')"
                     Case Else
-                        cmd.CommandText = "select * from folder"
+                        ' Only the volume's folders, each ID of the list bound to its own ? marker.
+                        Dim Ids As String() = FldsFilter.Replace("'", "").Split(","c)
+                        For Each Id As String In Ids
+                            cmd.Parameters.Append(cmd.CreateParameter("FLD_ID", ADODB.DataTypeEnum.adChar, ADODB.ParameterDirectionEnum.adParamInput, 24, Id.Trim))
+                        Next
+                        cmd.CommandText = "select * from folder where fld_id in (" & String.Join(", ", Enumerable.Repeat("?", Ids.Length)) & ")"
                 End Select
             Else
                 cmd.CommandText = "select * from folder"
@@ -46,8 +51,7 @@ Partial Public Class frmArchive
             FillArcVolFolders(Vol_id)
 
         Catch ex As Exception
-
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
     Private Sub ShowVolDocList(ByVal Vol_id As String, ByVal Fld As IDLocation, ByVal FNode As TreeNode)
@@ -75,7 +79,7 @@ Partial Public Class frmArchive
             Loop
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
     Private Sub ShowDocList(ByVal Fld As IDLocation, ByVal FNode As TreeNode)
@@ -85,6 +89,7 @@ Partial Public Class frmArchive
         Dim tmpNode As TreeNode
         Dim iconImage As Image
         Try
+            cmd.ActiveConnection = g_ManagerApplication.DB_Connection
             cmd.Parameters.Append(cmd.CreateParameter("FLD_ID", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 24, Fld.ID))
             cmd.CommandText = "select * from XDOC where FLD_ID=?"
             r = cmd.Execute
@@ -221,6 +226,7 @@ Partial Public Class frmArchive
                             Else
                                 ' Cancelling the path dialog leaves the form as it was and
                                 ' restores nothing.
+                                tryPath.Dispose()
                                 Exit Sub
                             End If
                         End If
@@ -285,6 +291,7 @@ Partial Public Class frmArchive
                     ' database.
                     If RestoreFLD(cn, ID.ID, Log) Then
                         If Not RestoreDOCS(cn, ID.ID, Log, Location) Then
+                            cn.Close()
                             frProgres.Close()
                             frProgres = Nothing
 
@@ -294,6 +301,7 @@ Partial Public Class frmArchive
                             Return False
                         End If
                     Else
+                        cn.Close()
                         frProgres.Close()
                         frProgres = Nothing
                         LF.RT = Log
@@ -302,6 +310,7 @@ Partial Public Class frmArchive
                         Return False
                     End If
                 Next
+                cn.Close()
                 frProgres.Close()
                 frProgres = Nothing
 
@@ -328,11 +337,10 @@ Partial Public Class frmArchive
             cmd.Parameters.Append(cmd.CreateParameter("VOL_ID", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 32, ID))
             Dim rs As Recordset
             rs = cmd.Execute
-            If Not rs.EOF Then
-                Return True
-            Else
-                Return False
-            End If
+            Dim Found As Boolean = Not rs.EOF
+            rs.Close()
+            cn.Close()
+            Return Found
 
 
         Catch ex As Exception
@@ -355,7 +363,7 @@ Partial Public Class frmArchive
             cn.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & Path & ";SourceType=DBF;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;")
             cmd.ActiveConnection = cn
             cmd.Parameters.Append(cmd.CreateParameter("VOL_ID", ADODB.DataTypeEnum.adVarChar, ADODB.ParameterDirectionEnum.adParamInput, 24, ID))
-            cmd.CommandText = "select * from VOLDAT group by FLD_ID where VOL_ID=?"
+            cmd.CommandText = "select * from VOLDAT where VOL_ID=? group by FLD_ID"
             rs = cmd.Execute
             If Not rs.EOF Then
                 Do While Not rs.EOF
@@ -365,8 +373,10 @@ Partial Public Class frmArchive
                     FldsList = FldsList & "'" & StrNull(rs.Fields("FLD_ID").Value) & "'"
                     rs.MoveNext()
                 Loop
+                cn.Close()
                 Return FldsList
             Else
+                cn.Close()
                 Return ""
             End If
 

@@ -96,7 +96,7 @@ Friend Class Host
         Insert(cn, Table, Values)
     End Sub
 
-    Private Shared Sub Insert(ByVal Conn As ADODB.Connection, ByVal Table As String, ByVal ParamArray Values As Object())
+    Friend Shared Sub Insert(ByVal Conn As ADODB.Connection, ByVal Table As String, ByVal ParamArray Values As Object())
         Dim rs As New ADODB.Recordset
         rs.Open(Table, Conn, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic, ADODB.CommandTypeEnum.adCmdTable)
         rs.AddNew()
@@ -111,14 +111,22 @@ Friend Class Host
     ''' The trimmed values of one column of the rows that Sql selects, in a folder of tables.
     ''' </summary>
     Public Shared Function Rows(ByVal Folder As String, ByVal Sql As String, ByVal Column As String) As List(Of String)
-        Dim c As New ADODB.Connection, Found As New List(Of String)
-        c.Open("Driver={Microsoft Visual FoxPro Driver};SourceDB=" & Folder & ";SourceType=DBF;Deleted=Yes;")
-        Dim rs As ADODB.Recordset = c.Execute(Sql)
+        Dim Found As New List(Of String)
+        Dim rs As ADODB.Recordset = Connect(Folder).Execute(Sql)
         While Not rs.EOF
             Found.Add(StrNull(rs.Fields(Column).Value))
             rs.MoveNext()
         End While
         Return Found
+    End Function
+
+    ''' <summary>
+    ''' A connection to a folder of tables.
+    ''' </summary>
+    Public Shared Function Connect(ByVal Folder As String) As ADODB.Connection
+        Dim c As New ADODB.Connection
+        c.Open("Driver={Microsoft Visual FoxPro Driver};SourceDB=" & Folder & ";SourceType=DBF;Deleted=Yes;")
+        Return c
     End Function
 
     ''' <summary>

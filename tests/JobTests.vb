@@ -207,6 +207,8 @@ Public Class JobTests
             UI.Begin()
             Dim f As frmArchive = h.SignIn("admin")
             Archive(h, f, "Yearly", "F1")
+            ' A folder row of the volume's database that its VOLDAT does not list is not offered.
+            Host.Insert(Host.Connect(Volume(h, "Yearly") & "database"), "FOLDER", "FLD_ID", "F9", "DESCRIPT", "Not in this volume")
             UI.Click(f.tbMain, f.tbbRestore)
             ' Only a folder that holds an archive is taken; the tree marks the archives below.
             UI.Expect(Of frmPathAdv)(Sub(p)

@@ -1,6 +1,6 @@
 ' Stand-in replacement of ADO and the Visual FoxPro ODBC driver over .dbf free tables:
 ' the small SQL dialect the callers send.
-'   SELECT * | col, ... FROM t [alias] [, t2 alias] [WHERE cond] [GROUP BY col]  (GROUP BY may come first)
+'   SELECT * | col, ... FROM t [alias] [, t2 alias] [WHERE cond] [GROUP BY col]
 '   DELETE FROM t WHERE cond
 '   UPDATE t SET col = expr [, ...] WHERE cond          (expr: col, '...', [...], CHR(n), ?, joined by +)
 '   CREATE DBF '<path>' (name C(n) | D | L | M | N(p, s) | T | I, ...)
@@ -91,14 +91,12 @@ Namespace ADODB
             mPos = clauses
             Dim where As List(Of Object()) = Nothing
             Dim groupBy As Integer() = Nothing
-            While Peek() <> ""
-                If Accept("WHERE") Then
-                    where = ParseCondition()
-                Else
-                    Expect("GROUP") : Expect("BY")
-                    groupBy = FindColumn(Take())
-                End If
-            End While
+            If Accept("WHERE") Then where = ParseCondition()
+            If Accept("GROUP") Then
+                Expect("BY")
+                groupBy = FindColumn(Take())
+            End If
+            If Peek() <> "" Then Throw New FormatException("Unexpected '" & Peek() & "'.")
 
             Dim columns As New List(Of DbfColumn)
             For Each oc As Integer() In outCols
