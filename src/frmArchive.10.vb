@@ -142,6 +142,8 @@ Partial Public Class frmArchive
                 ' the copy loop needs the target table to exist. Structure is read from DBtoDB
                 ' and the file is written under SourcePath.
                 If Not CreateTable(DBtoDB, DBtoArhive, SourcePath, TableName) Then
+                    DBtoArhive.Close()
+                    DBtoDB.Close()
                     Return False
                 End If
             Next
@@ -162,6 +164,7 @@ Partial Public Class frmArchive
                 rsData = cmData.Execute
                 ' check if record already exists
                 If rsData.EOF Then
+                    rsData.Close()
 
                     cmData = Nothing
                     cmData = New ADODB.Command
@@ -188,18 +191,23 @@ Partial Public Class frmArchive
                         rsData2.Close()
                         rsData2 = Nothing
                     End If
+                    rsData.Close()
                 Else
+                    rsData.Close()
                     Log.SelectionColor = Color.Blue
                     Log.AppendText(vbTab & TableName & ": Record already exist" & vbNewLine)
-                    ' A match in any table ends the whole method with True at once, so the
-                    ' tables later in the list are neither checked nor copied for this
-                    ' document.
-                    Return True
+                    ' A table that already holds the record is skipped; the tables later in
+                    ' the list are still checked and copied for this document.
+                    Continue For
                 End If
                 Log.AppendText(vbTab & TableName & ": successfully copied" & RecCount & "Records" & vbNewLine)
             Next
+            DBtoArhive.Close()
+            DBtoDB.Close()
             Return True
         Catch ex As Exception
+            Log.SelectionColor = Color.Red
+            Log.AppendText("Error:" & ex.ToString & vbNewLine)
             Return False
         End Try
     End Function
@@ -237,6 +245,7 @@ Partial Public Class frmArchive
                 sDBF += Fld.Name & " " & GetFieldType(Fld)
 
             Next
+            rsData.Close()
             sDBF += ")"
             ' Location must end with a backslash, because the file name is appended to it
             ' directly.
@@ -326,6 +335,7 @@ Partial Public Class frmArchive
                 rsData = cmData.Execute
                 Log.AppendText(vbTab & TableName & ": Successfully deleted Records" & vbNewLine)
             Next
+            DBtoDB.Close()
 
             Return True
         Catch ex As Exception

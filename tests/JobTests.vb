@@ -195,6 +195,8 @@ Public Class JobTests
             f.tvVols.SelectedNode = Vol
             Assert.Equal({"Smith John"}, f.lvFldsDocs.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
             f.lvFldsDocs.Items(0).Selected = True
+            ' A restore cut short earlier left the first triage table's row: the others still come back.
+            Host.Insert(Host.Connect(h.Db & "ctriage"), "bldrpt", "DOC_ID", "F1TRI", "FLD_ID", "F1", "ITEM", "bldrpt F1")
             Restore(f)
             UI.Finish()
             Restored(h)
@@ -252,6 +254,7 @@ Public Class JobTests
         Next
         Assert.Equal({"Referred to [clinic]?" & vbCrLf & "Yes; today"}, Host.Rows(h.Db, "select * from REFER01 where FLD_ID='F1'", "NOTE"))
         Assert.Equal(2, Host.Rows(h.Db & "ctriage", "select * from bldrpt", "FLD_ID").Count)
+        Assert.Equal(2, Host.Rows(h.Db & "ctriage", "select * from trnupd", "FLD_ID").Count)
         Assert.Equal("image F1", IO.File.ReadAllText(h.Docs & "F1DIR/scan.jpg"))
         Assert.True(IO.File.Exists(h.Docs & "F1DIR/letter.pdf"))
         Assert.Equal(2, IO.Directory.GetFiles(h.Docs & "logs").Length)
