@@ -394,6 +394,8 @@ Partial Public Class frmArchive
                     Else
                         lblDirections.Text = "Unable to locate volume, try again"
                     End If
+                Else
+                    FBD.Dispose()
                 End If
 
             Case "RESTORE"
@@ -517,7 +519,7 @@ Partial Public Class frmArchive
 
     ''' <summary>
     ''' Lists the volumes recorded in ARCVOL, with an "All" node first. Any error ends the listing
-    ''' and keeps the nodes already added.
+    ''' and clears the tree.
     ''' </summary>
     Private Sub ShowVolList()
         Dim cmd As New ADODB.CommandClass, rs As Recordset, trn As TreeNode, _
@@ -569,9 +571,11 @@ Partial Public Class frmArchive
 
                 rs.MoveNext()
             End While
+            rs.Close()
 
         Catch ex As Exception
-
+            ' A log that cannot be read leaves no node, so the caller reports it.
+            tvVols.Nodes.Clear()
         End Try
 
     End Sub
@@ -600,6 +604,8 @@ Partial Public Class frmArchive
                 trn.Nodes.Add("Locate: " & Path)
                 Rs.MoveNext()
             End While
+            Rs.Close()
+            cn.Close()
 
         Catch ex As Exception
 
@@ -639,7 +645,7 @@ Partial Public Class frmArchive
             End Select
 
         Catch ex As Exception
-
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
