@@ -157,30 +157,35 @@ Partial Public Class frmArchive
                 cmData.CommandText = mvar_FOrder.SelectF
                 rsData = cmData.Execute
                 lvFldsDocs.BeginUpdate()
-                While Not rsData.EOF
+                Try
+                    While Not rsData.EOF
 
-                    'Desc
-                    litem = lvFldsDocs.Items.Add(StrNull(rsData("FLD_DESC").Value))
-                    ' In this list the Tag location comes from VOL_ID, while FillFolders takes it
-                    ' from the Location column. Archive reads the Tag as an IDLocation.
-                    litem.Tag = New IDLocation(StrNull(rsData("FLD_ID").Value), StrNull(rsData("VOL_ID").Value))
-                    litem.ImageIndex = 0
-                    'VisibleID
-                    litem.SubItems.Add(StrNull(rsData("FLD_VIS_ID").Value))
-                    'Status
-                    litem.SubItems.Add("")
-                    'Send User
-                    litem.SubItems.Add("")
-                    'Createdate
-                    litem.SubItems.Add("")
+                        'Desc
+                        litem = lvFldsDocs.Items.Add(StrNull(rsData("FLD_DESC").Value))
+                        ' In this list the Tag location comes from VOL_ID, while FillFolders takes it
+                        ' from the Location column. Archive reads the Tag as an IDLocation.
+                        litem.Tag = New IDLocation(StrNull(rsData("FLD_ID").Value), StrNull(rsData("VOL_ID").Value))
+                        litem.ImageIndex = 0
+                        'VisibleID
+                        litem.SubItems.Add(StrNull(rsData("FLD_VIS_ID").Value))
+                        'Status
+                        litem.SubItems.Add("")
+                        'Send User
+                        litem.SubItems.Add("")
+                        'Createdate
+                        litem.SubItems.Add("")
 
-                    litem.SubItems.Add("")
+                        litem.SubItems.Add("")
 
-                    rsData.MoveNext()
-                End While
-                lvFldsDocs.EndUpdate()
+                        rsData.MoveNext()
+                    End While
+                Finally
+                    lvFldsDocs.EndUpdate()
+                End Try
+                rsData.Close()
             End If
         Catch ex As System.Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -202,29 +207,34 @@ Partial Public Class frmArchive
                 rsData = cmData.Execute
 
                 lvFldsDocs.BeginUpdate()
-                While Not rsData.EOF
+                Try
+                    While Not rsData.EOF
 
-                    'Desc
-                    litem = lvFldsDocs.Items.Add(StrNull(rsData("Descript").Value))
-                    ' Every row gets the same VolID passed in by the caller.
-                    litem.Tag = New IDLocation(StrNull(rsData("Fld_id").Value), VolID)
-                    litem.ImageIndex = 0
-                    'VisibleID
-                    litem.SubItems.Add(StrNull(rsData("Visible_id").Value))
-                    'Status
-                    litem.SubItems.Add(StrNull(rsData("Status").Value))
-                    'Send User
-                    litem.SubItems.Add(StrNull(rsData("Src_usr_nm").Value))
-                    'Createdate
-                    litem.SubItems.Add(StrNull(rsData("Createdate").Value))
+                        'Desc
+                        litem = lvFldsDocs.Items.Add(StrNull(rsData("Descript").Value))
+                        ' Every row gets the same VolID passed in by the caller.
+                        litem.Tag = New IDLocation(StrNull(rsData("Fld_id").Value), VolID)
+                        litem.ImageIndex = 0
+                        'VisibleID
+                        litem.SubItems.Add(StrNull(rsData("Visible_id").Value))
+                        'Status
+                        litem.SubItems.Add(StrNull(rsData("Status").Value))
+                        'Send User
+                        litem.SubItems.Add(StrNull(rsData("Src_usr_nm").Value))
+                        'Createdate
+                        litem.SubItems.Add(StrNull(rsData("Createdate").Value))
 
-                    litem.SubItems.Add("")
+                        litem.SubItems.Add("")
 
-                    rsData.MoveNext()
-                End While
-                lvFldsDocs.EndUpdate()
+                        rsData.MoveNext()
+                    End While
+                Finally
+                    lvFldsDocs.EndUpdate()
+                End Try
+                rsData.Close()
             End If
         Catch ex As System.Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -234,6 +244,15 @@ Partial Public Class frmArchive
         Dim litem As ListViewItem
 
         Try
+
+            ' A size pass of an earlier list is stopped before the list and its queue are
+            ' refilled; RunWorkerAsync below also needs the worker free. DoEvents keeps the UI
+            ' and the worker's completion events running meanwhile.
+            CanselSize = True
+            While BW.IsBusy
+                Application.DoEvents()
+            End While
+            CanselSize = False
 
             lvFldsDocs.Items.Clear()
             btnOK.Enabled = False
@@ -267,18 +286,14 @@ Partial Public Class frmArchive
 
                     rsData.MoveNext()
                 End While
+                rsData.Close()
                 If bFldSize Then
-                    ' RunWorkerAsync throws if the worker is still busy, so wait for the previous
-                    ' size pass to end. DoEvents keeps the UI and the worker's completion events
-                    ' running meanwhile.
-                    While BW.IsBusy
-                        Application.DoEvents()
-                    End While
                     BW.RunWorkerAsync()
                 End If
             End If
 
         Catch ex As System.Exception
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
         End Try
     End Sub
 
@@ -314,6 +329,7 @@ Partial Public Class frmArchive
                 End If
                 rsData.MoveNext()
             End While
+            rsData.Close()
             Return cnt
         Catch ex As System.Exception
             ' Returning -1 tells a failure apart from an empty folder, which returns 0. Nodes
@@ -344,6 +360,7 @@ Partial Public Class frmArchive
                 End If
                 rsData.MoveNext()
             End While
+            rsData.Close()
 
         Catch ex As System.Exception
             ' Returns -1 on any error and 0 for a folder with no existing files.
@@ -414,8 +431,8 @@ Partial Public Class frmArchive
             RTArcLog.AppendText("============================================" & vbCrLf)
 
             ArchiveInfo.ArchiveVolID = g_ManagerApplication.SystemUtility.GetGlobalID
-            ' Here "mm" is minutes, not months, so the set ID is the date plus the current minute.
-            ArchiveInfo.ArchiveVolSetID = Date.Now.ToString("yyyyMMdd-mm")
+            ' The set ID is the date plus the current hour and minute.
+            ArchiveInfo.ArchiveVolSetID = Date.Now.ToString("yyyyMMdd-HHmm")
 
             ' The layout is Location\Desc\MMddyyyy-hhmmssffff\, so each run gets its own
             ' subfolder. "hh" is the 12-hour clock and "ffff" is ten-thousandths of a second.
@@ -432,7 +449,10 @@ Partial Public Class frmArchive
             RTArcLog.AppendText("Saving files to " & ArchiveInfo.ArchFullPath & vbCrLf)
 
             'Create directory structure for saving
-            If ArchivePathCreator(ArchiveInfo) Is Nothing Then Return False
+            If ArchivePathCreator(ArchiveInfo) Is Nothing Then
+                ArchiveInfo.cnArchive.Close()
+                Return False
+            End If
             ' This runs after ArchivePathCreator, so the archive tables already exist.
             ArcVolRecord(ArchiveInfo, ArchiveInfo.Description, RTArcLog.Tag)
 
@@ -534,6 +554,7 @@ Partial Public Class frmArchive
                 End If
                 strFields = strFields & Field.Name & " " & GetFieldType(Field)
             Next
+            rsTable.Close()
             strFields = strFields & ")"
 
             cmCommand.CommandText = "CREATE DBF '" & Location & TableName & ".dbf' " & strFields
