@@ -454,7 +454,14 @@ Partial Public Class frmArchive
                 Return False
             End If
             ' This runs after ArchivePathCreator, so the archive tables already exist.
-            ArcVolRecord(ArchiveInfo, ArchiveInfo.Description, RTArcLog.Tag)
+            If ArcVolRecord(ArchiveInfo, ArchiveInfo.Description, RTArcLog.Tag) = False Then
+                frLog.RT = RTArcLog
+                frLog.ShowDialog()
+                btnStartOver.PerformClick()
+                ArchiveInfo.cnArchive.Close()
+                ArchiveInfo.cnArchive = Nothing
+                Return False
+            End If
 
             'Progress window
             If frProgres Is Nothing Then
@@ -473,7 +480,16 @@ Partial Public Class frmArchive
                 ' were archived, so a failure stops before that folder is removed. Folders done in
                 ' earlier passes stay deleted.
                 If ArchiveFLD(ArchiveInfo.cnArchive, id.ID, RTArcLog) = True Then
-                    AddArcDat(ArchiveInfo, id.ID, "")
+                    If AddArcDat(ArchiveInfo, id.ID, "") = False Then
+                        frProgres.Close()
+                        frProgres = Nothing
+                        frLog.RT = RTArcLog
+                        frLog.ShowDialog()
+                        btnStartOver.PerformClick()
+                        ArchiveInfo.cnArchive.Close()
+                        ArchiveInfo.cnArchive = Nothing
+                        Return False
+                    End If
                     ' On failure the log is shown, the form is reset through btnStartOver and the
                     ' archive connection is closed.
                     If ArchiveDOCS(ArchiveInfo, id.ID, RTArcLog, id.Location, DestSize) = False Then

@@ -14,10 +14,10 @@ Partial Public Class frmArchive
 
 #Region "String Object Manipulation"
     Public Function ArcVolRecord(ByVal ArchiveInfo As ArchiveInfo, ByVal Descript As String, ByVal LogName As String) As Boolean
+        Dim aRcConn As ADODB.Connection = Nothing
         Try
             Dim Rs As Recordset
             Dim Arc_date As Date
-            Dim aRcConn As ADODB.Connection
             ' Captured once so the central and volume records carry the same date and time.
             Arc_date = Date.Now
             ' open the archive volume information file
@@ -50,7 +50,7 @@ Partial Public Class frmArchive
             Rs = New Recordset
 
             ' The ARCVOL row is already saved here, so an exception from now on leaves a central
-            ' record with no VOLINFO row.
+            ' record with no VOLINFO row, and the result is False.
             Rs.Open("VOLINFO", aRcConn, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, CommandTypeEnum.adCmdTable)
             Rs.AddNew()
             Rs.Fields("VOL_ID").Value = ArchiveInfo.ArchiveVolID
@@ -65,11 +65,14 @@ Partial Public Class frmArchive
             Rs.Close()
             aRcConn.Close()
             aRcConn = Nothing
+            Return True
         Catch ex As Exception
+            If aRcConn IsNot Nothing Then aRcConn.Close()
         End Try
+        Return False
     End Function
     Public Function AddArcDat(ByVal ArchiveInfo As ArchiveInfo, ByVal Fld_id As String, ByVal Doc_id As String) As Boolean
-        Dim aRcConn As ADODB.Connection
+        Dim aRcConn As ADODB.Connection = Nothing
         Dim ARcRs As ADODB.Recordset 'Recordset for archive history information file
         Dim cmd As New ADODB.Command
         Dim Rs As New Recordset
@@ -126,9 +129,13 @@ Partial Public Class frmArchive
             ARcRs.Close()
             Rs.Update()
             Rs.Close()
+            aRcConn.Close()
+            Return True
 
         Catch ex As Exception
+            If aRcConn IsNot Nothing Then aRcConn.Close()
         End Try
+        Return False
     End Function
     Public Function DeleteDocs(ByVal Fld_id As String, ByVal location As String, ByRef Log As System.Windows.Forms.RichTextBox) As Boolean
         Dim Rs As New ADODB.Recordset
