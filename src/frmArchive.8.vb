@@ -153,12 +153,14 @@ Partial Public Class frmArchive
                 If DeleteDOC(Rs, location, StrNull(Rs.Fields("LOCATION").Value), Log) Then Rs.Delete()
                 Rs.MoveNext()
             End While
+            Rs.Close()
             Return True
         Catch ex As Exception
             ' Rows removed before the error stay removed; the full exception text is logged in red
             ' and the result is False.
             Log.SelectionColor = System.Drawing.Color.Red
             Log.AppendText("Error:" & ex.ToString & vbNewLine)
+            Rs.Close()
         End Try
         Return False
     End Function
