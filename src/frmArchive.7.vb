@@ -167,7 +167,7 @@ Partial Public Class frmArchive
                     rcTemp.AddNew()
                     For Each fld In rcFrom.Fields
                         If fld.Type = ADODB.DataTypeEnum.adLongVarChar Then
-                            memoList.Add(New MemoFieldNameAndValue(fld.Name, CStr(fld.Value), TableName))
+                            memoList.Add(New MemoFieldNameAndValue(fld.Name, If(IsDBNull(fld.Value), "", CStr(fld.Value)), TableName))
                             rcTemp.Fields(fld.Name).Value = ""
                         Else
                             rcTemp.Fields(fld.Name).Value = fld.Value
