@@ -118,6 +118,7 @@ Partial Public Class frmArchive
                 Else
                     Log.AppendText(vbTab & vbTab & "Document Med01 is Missing" & vbCrLf)
                     'not exist, so skip
+                    rcTemp.Close()
                 End If
             Else
                 Log.SelectionColor = Color.Blue
@@ -130,6 +131,7 @@ Partial Public Class frmArchive
         Catch ex As Exception
             Log.SelectionColor = Color.Red
             Log.AppendText("Error:" & ex.ToString & vbCrLf)
+            If rcTemp IsNot Nothing Then rcTemp.Close()
         End Try
         Return False
     End Function
@@ -184,6 +186,7 @@ Partial Public Class frmArchive
                 Else
                     Log.AppendText(vbTab & vbTab & "Document " & TableName & " is Missing" & vbCrLf)
                     'not exist, so skip
+                    rcTemp.Close()
                 End If
             Else
                 Log.SelectionColor = Color.Blue
@@ -195,6 +198,7 @@ Partial Public Class frmArchive
         Catch ex As Exception
             Log.SelectionColor = Color.Red
             Log.AppendText("Error:" & ex.ToString & vbCrLf)
+            If rcTemp IsNot Nothing Then rcTemp.Close()
         End Try
         Return False
     End Function
