@@ -305,13 +305,13 @@ Partial Public Class frmArchive
 
                     recFLD.Delete()
                     recFLD.UpdateBatch()
-                    If System.IO.Directory.GetFiles(DocPath & "\" & UNCSource).Length > 0 Then
+                    If System.IO.Directory.Exists(DocPath & "\" & UNCSource) AndAlso System.IO.Directory.GetFileSystemEntries(DocPath & "\" & UNCSource).Length > 0 Then
                         Log.AppendText("============================================" & vbCrLf)
                         Log.SelectionColor = Color.Red
                         Log.AppendText("Folder  ID# (" & VisibleID & ") cannot be deleted, folder is not empty" & vbCrLf)
                         Log.AppendText("============================================" & vbCrLf)
                     Else
-                        System.IO.Directory.Delete(DocPath & "\" & UNCSource)
+                        If System.IO.Directory.Exists(DocPath & "\" & UNCSource) Then System.IO.Directory.Delete(DocPath & "\" & UNCSource)
                         Log.AppendText("============================================" & vbCrLf)
                         Log.AppendText("Folder  ID# (" & VisibleID & ") was deleted" & vbCrLf)
                         Log.AppendText("============================================" & vbCrLf)
@@ -322,6 +322,7 @@ Partial Public Class frmArchive
                 Log.SelectionColor = Color.Beige
                 Log.AppendText("Folder: ID# (" & Fld_id & ") Cannot be deleted, missing" & vbCrLf)
             End If
+            recFLD.Close()
             Return True
         Catch ex As Exception
             Log.SelectionColor = Color.Red
