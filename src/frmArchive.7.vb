@@ -354,6 +354,7 @@ Partial Public Class frmArchive
                 End If
                 tableDef = tableDef & fld.Name & " " & GetFieldType(fld)
             Next
+            rcTemp.Close()
             tableDef = tableDef & ")"
             'The volinfo.dbf  is used by archive media to identify the media id. The ARCHIVE code stores the lowest volume id stored on that media.
             'No need to store volume info here.
@@ -363,6 +364,7 @@ Partial Public Class frmArchive
             cmdTemp.Execute()
             Return True
         Catch ex As Exception
+            MsgBox(ex.ToString)
         End Try
         Return False
     End Function
@@ -389,6 +391,7 @@ Partial Public Class frmArchive
                 End If
                 tableDef = tableDef & fld.Name & " " & GetFieldType(fld)
             Next
+            rcTemp.Close()
 
             tableDef = tableDef & ")"
             cmdTemp.CommandText = "CREATE DBF '" & Location & "voldat.dbf'" & tableDef
@@ -396,6 +399,7 @@ Partial Public Class frmArchive
             cmdTemp.Execute()
             Return True
         Catch ex As Exception
+            MsgBox(ex.ToString)
         End Try
         Return False
     End Function
