@@ -131,7 +131,6 @@ Partial Public Class frmArchive
         Catch ex As Exception
             Log.SelectionColor = Color.Red
             Log.AppendText("Error:" & ex.ToString & vbCrLf)
-            If rcTemp IsNot Nothing Then rcTemp.Close()
         End Try
         Return False
     End Function
@@ -198,7 +197,6 @@ Partial Public Class frmArchive
         Catch ex As Exception
             Log.SelectionColor = Color.Red
             Log.AppendText("Error:" & ex.ToString & vbCrLf)
-            If rcTemp IsNot Nothing Then rcTemp.Close()
         End Try
         Return False
     End Function

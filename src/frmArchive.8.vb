@@ -160,7 +160,6 @@ Partial Public Class frmArchive
             ' and the result is False.
             Log.SelectionColor = System.Drawing.Color.Red
             Log.AppendText("Error:" & ex.ToString & vbNewLine)
-            Rs.Close()
         End Try
         Return False
     End Function

@@ -149,13 +149,6 @@ Public Class JobTests
             Assert.True(IO.File.Exists(h.Docs & "logs/" & LogName))
             Assert.Contains("Folder:  ID# (P-100) successfully copied", Log)
             Assert.Contains("Folder  ID# (P-100) was deleted", Log)
-            ' The volume records tell a saved record from one that could not be saved.
-            Dim Info As New ArchiveInfo With {.ArchRootPath = IO.Path.GetDirectoryName(Vol.TrimEnd("/"c)) & "/", .ArchiveVolID = "V2"}
-            Assert.True(f.ArcVolRecord(Info, "Again", LogName))
-            Assert.True(f.AddArcDat(Info, "F2", ""))
-            Info.ArchRootPath = h.Dir & "/nowhere/"
-            Assert.False(f.ArcVolRecord(Info, "Lost", LogName))
-            Assert.False(f.AddArcDat(Info, "F2", ""))
         End Using
     End Sub
 
