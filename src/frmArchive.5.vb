@@ -175,6 +175,8 @@ Partial Public Class frmArchive
             End While
 
             Dim i As Integer
+            ' Set once this method has started a volume of its own (see below).
+            Dim NewVolume As Boolean = False
             i = 0
             While arDocs.Count > 0
                 Dim aDoc As aDocument = arDocs.Item(i)
@@ -223,13 +225,20 @@ Partial Public Class frmArchive
                     ' Smaller documents can still use up the remaining budget.
                     i = i + 1
                     ' Nothing left fits, so a new volume is started and every remaining document
-                    ' is retried against a fresh budget.
+                    ' is retried against a fresh budget. When the volume started here last has
+                    ' taken nothing of its budget yet, no fresh volume can hold what is left, and
+                    ' the folder fails.
                     If i >= arDocs.Count Then
+                        If NewVolume AndAlso FileSize = DestSize - ArchiveDirSize Then
+                            Log.SelectionColor = Color.Red
+                            Log.AppendText("Error: Document " & aDoc.Descript & " does not fit an empty volume" & vbCrLf)
+                            Return False
+                        End If
+                        NewVolume = True
                         ArchiveInfo.ArchiveVolNumber += 1
                         ArchiveInfo.ArchiveVolID = g_ManagerApplication.SystemUtility.GetGlobalID()
-                        ' "mm" is minutes, not month, so volumes started in the same minute get
-                        ' the same set ID.
-                        ArchiveInfo.ArchiveVolSetID = DateTime.Now.ToString("yyyyMMdd-mm")
+                        ' The set ID is the date, hour (0-23) and minute the volume starts.
+                        ArchiveInfo.ArchiveVolSetID = DateTime.Now.ToString("yyyyMMdd-HHmm")
                         Log.AppendText("============================================" & vbCrLf)
                         Log.AppendText(vbCrLf)
                         Log.AppendText("Session ID " & ArchiveInfo.ArchiveVolSetID & vbCrLf)

@@ -28,7 +28,7 @@ Public Class JobTests
     ''' <summary>
     ''' Starts the chosen job with OK and gives the text of the log that it shows.
     ''' </summary>
-    Private Shared Function Confirm(ByVal f As frmArchive) As String
+    Friend Shared Function Confirm(ByVal f As frmArchive) As String
         Dim Log As String = ""
         UI.Expect(Of frmLog)(Sub(l)
                                  Log = l.RT.Text

@@ -105,6 +105,33 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub Archive_StopsOnADocumentThatNoEmptyVolumeHolds()
+        Using h As New Host
+            ' A whole CD: frmWarning takes it, but a volume's own tables leave it too little room.
+            Using File As IO.FileStream = IO.File.OpenWrite(h.Docs & "F1DIR/letter.pdf")
+                File.SetLength(629145600)
+            End Using
+            IO.Directory.CreateDirectory(h.Dest)
+            UI.Begin()
+            Dim f As frmArchive = h.SignIn("admin")
+            UI.Expect(Of frmFilter)(Sub(d) d.btnOK.PerformClick())
+            UI.Click(f.tbMain, f.tbbArchive)
+            f.lvFldsDocs.Items("F1").Selected = True
+            UI.Expect(Of frmWarning)(Sub(w)
+                                         w.tbName.Text = "Cd"
+                                         w.cbArchiveSize.SelectedIndex = 1
+                                         w.tbPath.Text = h.Dest
+                                         w.btnOK.PerformClick()
+                                     End Sub)
+            Dim Log As String = JobTests.Confirm(f)
+            UI.Finish()
+            Assert.Contains("Error: Document PDF of F1 does not fit an empty volume", Log)
+            Assert.Equal(2, IO.Directory.GetDirectories(IO.Directory.GetDirectories(h.Dest & "/Cd")(0)).Length)
+            Assert.Contains("F1", Host.Rows(h.Db, "select * from FOLDER", "FLD_ID"))
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Search_ChecksEachValueByItsFieldType()
         Using h As New Host
             UI.Begin()
