@@ -154,7 +154,7 @@ Partial Public Class frmArchive
             ArchDocs = 0
             arDocs = New ArrayList
             While Not rs.EOF
-                Dim ada As New aDocument(rs.Fields("DOC_ID").Value, rs.Fields("FLD_ID").Value, rs.Fields("LOCATION").Value)
+                Dim ada As New aDocument(rs.Fields("DOC_ID").Value, rs.Fields("FLD_ID").Value, StrNull(rs.Fields("LOCATION").Value))
                 ada.Descript = StrNull(rs.Fields("DESCRIPT").Value)
                 ada.Location = StrNull(rs.Fields("LOCATION").Value)
                 ' File sizes are read only when a limit is set. LOCATION is tried first as a full

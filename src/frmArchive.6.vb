@@ -36,7 +36,8 @@ Partial Public Class frmArchive
             rs = cmd.Execute
 
             'Calculate paths
-            Dim strDocLoc As String = StrNull(rs.Fields("LOCATION").Value)
+            ' A document missing from XDOC has no location; nothing is copied for it below.
+            Dim strDocLoc As String = If(rs.EOF, "", StrNull(rs.Fields("LOCATION").Value))
             Dim strFromPath As String
             Dim strToPath As String
             strToPath = PathTo
