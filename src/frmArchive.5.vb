@@ -76,8 +76,9 @@ Partial Public Class frmArchive
                 Try
                     Select Case RecordSetTo.Fields(fld.Name).Type
                         Case ADODB.DataTypeEnum.adChar
-                            ' Fixed-width text is cut to the destination column width.
-                            RecordSetTo.Fields(fld.Name).Value = CStr(fld.Value).Substring(0, RecordSetTo.Fields(fld.Name).DefinedSize)
+                            ' Fixed-width text is cut to the destination column width; shorter text
+                            ' and null go in as they are.
+                            RecordSetTo.Fields(fld.Name).Value = If(IsDBNull(fld.Value), fld.Value, Strings.Left(CStr(fld.Value), RecordSetTo.Fields(fld.Name).DefinedSize))
                         Case Else
                             RecordSetTo.Fields(fld.Name).Value = fld.Value
                     End Select

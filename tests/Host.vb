@@ -92,6 +92,14 @@ Friend Class Host
         Add("XDOC", "DOC_ID", Fld & Kind, "FLD_ID", Fld, "DESCRIPT", Kind & " of " & Fld, "VISIBLE_ID", Fld & "-" & Kind, "DOCTYPE", DocType, "LOCATION", Location, "TEMPLATEID", If(DocType = "SOFORM01", "T-VITALS", ""))
     End Sub
 
+    ''' <summary>
+    ''' Makes a table again, empty, with one column's definition changed (for example wider).
+    ''' </summary>
+    Public Sub Remake(ByVal Table As String, ByVal Column As String, ByVal NewColumn As String)
+        IO.File.Delete(Db & Table & ".dbf")
+        cn.Execute("CREATE DBF '" & Db & Table & ".dbf' (" & Tables.First(Function(t) t(0) = Table)(1).Replace(Column, NewColumn) & ")")
+    End Sub
+
     Public Sub Add(ByVal Table As String, ByVal ParamArray Values As Object())
         Insert(cn, Table, Values)
     End Sub

@@ -187,6 +187,9 @@ Public Class JobTests
             UI.Begin()
             Dim f As frmArchive = h.SignIn("admin")
             Archive(h, f, "Yearly", "F1")
+            ' The host's FOLDER columns grew wider since: the shorter archived texts go in whole.
+            h.Remake("FOLDER", "DESCRIPT C(40)", "DESCRIPT C(60)")
+            h.Add("FOLDER", "FLD_ID", "F2")
             UI.Click(f.tbMain, f.tbbRestore)
             UI.Click(f.tbMain, f.tbbLog)
             Assert.Equal("All", f.tvVols.Nodes(0).Text)
