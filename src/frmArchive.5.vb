@@ -46,12 +46,13 @@ Partial Public Class frmArchive
             oComm.CommandText = "select FLD_ID,DESCRIPT,VISIBLE_ID from FOLDER where FLD_ID=?"
             oComm.Parameters.Append(oComm.CreateParameter("FLD_ID", ADODB.DataTypeEnum.adChar, ParameterDirectionEnum.adParamInput, 24, Fld_id))
             rs = oComm.Execute
-            ' Returns True whether the folder was copied, skipped, or not found in the source.
-            ' Only an exception gives False.
+            ' Returns True when the folder was copied or is already in the archive. A failed
+            ' copy (or a folder missing from the source) or an exception gives False.
             If rs.EOF Then
                 rsSource.Open("select * from FOLDER", cnArchive, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
-                CopyFolder(rsSource, g_ManagerApplication.DB_Connection, Fld_id, Log)
+                Dim Copied As Boolean = CopyFolder(rsSource, g_ManagerApplication.DB_Connection, Fld_id, Log)
                 rsSource.Close()
+                If Not Copied Then Return False
             Else
                 Log.SelectionColor = Color.Blue
                 Log.AppendText("Folder: ID# (" & StrNull(rs.Fields("VISIBLE_ID").Value) & ") Exists, Skipped" & vbCrLf)
@@ -87,7 +88,8 @@ Partial Public Class frmArchive
                     Debug.Write(fld.DefinedSize & "-" & RecordSetTo.Fields(fld.Name).DefinedSize)
                     Debug.Write(ex.ToString)
                     Log.AppendText(ex.ToString & vbCrLf)
-                    ' The first failing field stops the copy without calling Update.
+                    ' The first failing field stops the copy and drops the unwritten new row.
+                    RecordSetTo.CancelUpdate()
                     Return False
                 End Try
 
@@ -196,12 +198,16 @@ Partial Public Class frmArchive
                         rsSource.Open("XDOC", ArchiveInfo.cnArchive, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, 2)
                         If CopyDoc(rsSource, g_ManagerApplication.DB_Connection, aDoc.Doc_id, Log) Then
                             ' The archive record is added only when the XDOC row was actually
-                            ' copied. File data is copied either way, and a failure there stops
-                            ' the whole folder.
+                            ' copied. A failure there, or in copying the file data, stops the
+                            ' whole folder.
                             AddArcDat(ArchiveInfo, Fld_id, aDoc.Doc_id)
+                        Else
+                            rsSource.Close()
+                            Return False
                         End If
                         If Not CopyDocData(g_ManagerApplication.DB_Connection, ArchiveInfo.cnArchive, aDoc.Doc_id, _
                                    aDoc.Fld_id, DocPath, ArchiveInfo.DocPath, ArchiveInfo.DBPath, Log, "ARCHIVE", ArchiveInfo.ArchFullPath) Then
+                            rsSource.Close()
                             Return False
                         End If
                         FileSize = FileSize - aDoc.AvrDocSize
@@ -273,6 +279,7 @@ Partial Public Class frmArchive
         Catch ex As Exception
             Log.SelectionColor = Color.Red
             Log.AppendText("Error:" & ex.ToString & vbCrLf)
+            If rsSource IsNot Nothing Then rsSource.Close()
         End Try
         Return False
     End Function
@@ -302,6 +309,8 @@ Partial Public Class frmArchive
         Catch ex As Exception
             Log.SelectionColor = Color.Red
             Log.AppendText("Error:" & ex.ToString & vbCrLf)
+            ' A row left half copied by AddNew is dropped, so the caller can close the recordset.
+            RecordSetTo.CancelUpdate()
         End Try
         Return False
     End Function

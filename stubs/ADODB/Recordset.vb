@@ -103,6 +103,15 @@ Namespace ADODB
             mChanged = Nothing
         End Sub
 
+        ''' <summary>Drops the row started by AddNew, unwritten; without one it does nothing.</summary>
+        Public Sub CancelUpdate()
+            If Not mAdding Then Return
+            mRows.RemoveAt(mPos)
+            mRecNos.RemoveAt(mPos)
+            mAdding = False
+            mChanged = Nothing
+        End Sub
+
         ''' <summary>Every change is already written; this only saves a pending edit.</summary>
         Public Sub UpdateBatch()
             Update()
