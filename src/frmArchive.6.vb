@@ -309,8 +309,11 @@ Partial Public Class frmArchive
                 ' Options 2 opens FORMDEF as a table. The keyset cursor and optimistic locking
                 ' make the recordset updatable for adding rows.
                 RsTo.Open("FORMDEF", DBTo, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, 2)
-                ' The definition is read from g_ManagerApplication.DB_Connection, not from DBFrom.
-                If CopyForm(RsTo, g_ManagerApplication.DB_Connection, TemplateID, Log) Then
+                ' The definition is read from DBFrom, the side the document comes from. A failed
+                ' copy fails the document.
+                If Not CopyForm(RsTo, DBFrom, TemplateID, Log) Then
+                    RsTo.Close()
+                    Return False
                 End If
                 RsTo.Close()
                 RsTo = Nothing
@@ -343,7 +346,8 @@ Partial Public Class frmArchive
                     RsTo.Open(strTable, DBTo, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, 2)
                     RsTo.AddNew()
                     ' Every source column is copied by name. The target table must have each of
-                    ' these columns, or the assignment throws and the method returns False.
+                    ' these columns, or the assignment throws and the method returns False
+                    ' (the Catch closes RsTo).
                     For Each fld In Rs.Fields
                         RsTo.Fields(fld.Name).Value = fld.Value
                     Next
@@ -364,8 +368,12 @@ Partial Public Class frmArchive
             Return True
         Catch ex As Exception
             ' Exceptions here are logged in the current colour with no "Error:" prefix, and the
-            ' method returns False.
+            ' method returns False. A target recordset still open is closed, its new row dropped.
             Log.AppendText(ex.ToString & vbNewLine)
+            If RsTo IsNot Nothing Then
+                RsTo.CancelUpdate()
+                RsTo.Close()
+            End If
         End Try
         Return False
     End Function
