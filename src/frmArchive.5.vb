@@ -198,9 +198,12 @@ Partial Public Class frmArchive
                         rsSource.Open("XDOC", ArchiveInfo.cnArchive, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, 2)
                         If CopyDoc(rsSource, g_ManagerApplication.DB_Connection, aDoc.Doc_id, Log) Then
                             ' The archive record is added only when the XDOC row was actually
-                            ' copied. A failure there, or in copying the file data, stops the
-                            ' whole folder.
-                            AddArcDat(ArchiveInfo, Fld_id, aDoc.Doc_id)
+                            ' copied. A failure there, in the archive record, or in copying the
+                            ' file data, stops the whole folder.
+                            If Not AddArcDat(ArchiveInfo, Fld_id, aDoc.Doc_id) Then
+                                rsSource.Close()
+                                Return False
+                            End If
                         Else
                             rsSource.Close()
                             Return False
@@ -256,7 +259,9 @@ Partial Public Class frmArchive
                             Return False
                         End If
 
-                        ArcVolRecord(ArchiveInfo, ArchiveInfo.Description, Log.Tag)
+                        If Not ArcVolRecord(ArchiveInfo, ArchiveInfo.Description, Log.Tag) Then
+                            Return False
+                        End If
 
                         FileSize = DestSize
                         If FileSize > 0 Then

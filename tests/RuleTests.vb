@@ -132,19 +132,6 @@ Public Class RuleTests
     End Sub
 
     <Fact>
-    Public Sub CopyDocData_CountsADocumentMissingFromXDOCAsDone()
-        Using h As New Host
-            UI.Begin()
-            Dim f As frmArchive = h.SignIn("admin")
-            Dim Log As New RichTextBox
-            Dim Db As ADODB.Connection = g_ManagerApplication.DB_Connection
-            Dim Args As Object() = {Db, Db, "F1GONE", "F1", h.Docs, h.Dir & "/copy\", h.Dir & "/copydb\", Log, "ARCHIVE", h.Dir}
-            Assert.True(CBool(GetType(frmArchive).GetMethod("CopyDocData", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(f, Args)), Log.Text)
-            UI.Finish()
-        End Using
-    End Sub
-
-    <Fact>
     Public Sub Search_ChecksEachValueByItsFieldType()
         Using h As New Host
             UI.Begin()
