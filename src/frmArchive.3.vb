@@ -402,8 +402,9 @@ Partial Public Class frmArchive
                 ' A keyset cursor with optimistic locking gives an updatable recordset that
                 ' CopyFolder can add the folder row to.
                 rsArchive.Open("select * from FOLDER", g_ManagerApplication.DB_Connection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
-                CopyFolder(rsArchive, cnArchive, Fld_id, Log)
+                Dim Copied As Boolean = CopyFolder(rsArchive, cnArchive, Fld_id, Log)
                 rsArchive.Close()
+                If Not Copied Then Return False
             Else
                 Log.SelectionColor = Color.Blue
                 Log.AppendText("Folder: ID# (" & StrNull(rsMain.Fields("VISIBLE_ID").Value) & ") Exists, Skipped" & vbNewLine)
@@ -450,7 +451,9 @@ Partial Public Class frmArchive
                 If rsDest.EOF Then
                     rsDest2 = New Recordset
                     rsDest2.Open("select * from XDOC", g_ManagerApplication.DB_Connection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic)
-                    If CopyDoc(rsDest2, cnArchive, rsMain.Fields("DOC_ID").Value, Log) Then
+                    If Not CopyDoc(rsDest2, cnArchive, rsMain.Fields("DOC_ID").Value, Log) Then
+                        rsDest2.Close()
+                        Return False
                     End If
                     rsDest2.Close()
                     rsDest2 = Nothing
