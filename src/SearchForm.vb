@@ -391,9 +391,8 @@ Public Class SearchForm
     Private Function Conv_Value(ByVal Val As String, ByVal Type As ADODB.DataTypeEnum) As Object
         Select Case Type
             Case ADODB.DataTypeEnum.adNumeric, ADODB.DataTypeEnum.adInteger
-                ' Converting the string goes through Double and rounds half to even, so "2.5"
-                ' becomes 2 and "3.5" becomes 4.
-                Return CType(Val, Integer)
+                ' Converted to Decimal, so a fractional value such as "2.5" keeps its fraction.
+                Return CType(Val, Decimal)
             Case ADODB.DataTypeEnum.adDBDate, ADODB.DataTypeEnum.adDBTime, ADODB.DataTypeEnum.adDBTimeStamp
                 Dim d As Date
 
@@ -410,60 +409,62 @@ Public Class SearchForm
     Private Sub btnSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSearch.Click
         Dim n As String = "", c As String, k As String, i As Int16, lv As ListValue, cmd As ADODB.Command = New ADODB.Command
 
-        For i = 0 To lvFields.Items.Count - 1
-            ' Rows still showing "Select" or with an empty value are skipped. This always covers
-            ' the blank row kept at the end of the grid.
-            If lvFields.Items(i).SubItems(2).Text = String.Empty OrElse _
-            lvFields.Items(i).SubItems(1).Text = "Select" OrElse _
-            lvFields.Items(i).SubItems(0).Text = "Select" Then Continue For
-
-            ' The grid stores the condition's display name, not the ShortName from FillCond, so
-            ' the operator comes from GetCond. "Contains" maps to "like" here, not to "%".
-            c = GetCond(lvFields.Items(i).SubItems(1).Text)
-
-            If n <> String.Empty Then
-                n &= " and "
-            End If
-
-            lv = CType(lvFields.Items(i).Tag, ListValue)
-
-            Select Case c
-                Case "="
-                    n &= " t." & lv.ShortName & " " & c & " ?"
-
-                    ' Each "?" and its parameter are appended in the same iteration, so the
-                    ' positional order of parameters always matches the order of placeholders in
-                    ' n.
-                    cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, Conv_Value(lvFields.Items(i).SubItems(2).Text, lv.Type)))
-                Case "like"
-                    n &= " t." & lv.ShortName & " " & c & " ?"
-
-                    ' Conv_Value gets the value with a trailing "%" and the leading one is added
-                    ' here, so "abc" becomes "%abc%" for a contains match.
-                    cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, "%" & Conv_Value(lvFields.Items(i).SubItems(2).Text & "%", lv.Type)))
-                Case ">"
-                    n &= " t." & lv.ShortName & " " & c & " ?"
-
-                    cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, Conv_Value(lvFields.Items(i).SubItems(2).Text, lv.Type)))
-                Case "<"
-                    n &= " t." & lv.ShortName & " " & c & " ?"
-
-                    cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, Conv_Value(lvFields.Items(i).SubItems(2).Text, lv.Type)))
-            End Select
-        Next
-
-        ' If no row holds a complete field, condition and value, nothing is sent to the parent and
-        ' Result is not raised.
-        If n = String.Empty Then Exit Sub
-
-        ' The join can return several t rows for one folder, and GROUP BY f.fld_id reduces the
-        ' result to one row per folder.
-        k = "select f.location,f.descript,f.fld_id,f.visible_id,f.status,f.usr_ste_nm,f.createdate,f.Src_usr_nm from folder f," & cbTables.SelectedValue & " t where f.fld_id=t.fld_id and " & n & " GROUP BY f.fld_id"
-
-        ' mvar_Par is typed Object, so FOrder is resolved at run time. The form passed to New must
-        ' expose a writable FOrder, or the Catch below shows the member error and Result is not
-        ' raised.
+        ' A value that passed the check but does not convert, such as "1-1" for a number, is
+        ' shown by the Catch below.
         Try
+            For i = 0 To lvFields.Items.Count - 1
+                ' Rows still showing "Select" or with an empty value are skipped. This always covers
+                ' the blank row kept at the end of the grid.
+                If lvFields.Items(i).SubItems(2).Text = String.Empty OrElse _
+                lvFields.Items(i).SubItems(1).Text = "Select" OrElse _
+                lvFields.Items(i).SubItems(0).Text = "Select" Then Continue For
+
+                ' The grid stores the condition's display name, not the ShortName from FillCond, so
+                ' the operator comes from GetCond. "Contains" maps to "like" here, not to "%".
+                c = GetCond(lvFields.Items(i).SubItems(1).Text)
+
+                If n <> String.Empty Then
+                    n &= " and "
+                End If
+
+                lv = CType(lvFields.Items(i).Tag, ListValue)
+
+                Select Case c
+                    Case "="
+                        n &= " t." & lv.ShortName & " " & c & " ?"
+
+                        ' Each "?" and its parameter are appended in the same iteration, so the
+                        ' positional order of parameters always matches the order of placeholders in
+                        ' n.
+                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, Conv_Value(lvFields.Items(i).SubItems(2).Text, lv.Type)))
+                    Case "like"
+                        n &= " t." & lv.ShortName & " " & c & " ?"
+
+                        ' Conv_Value gets the value with a trailing "%" and the leading one is added
+                        ' here, so "abc" becomes "%abc%" for a contains match.
+                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, "%" & Conv_Value(lvFields.Items(i).SubItems(2).Text & "%", lv.Type)))
+                    Case ">"
+                        n &= " t." & lv.ShortName & " " & c & " ?"
+
+                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, Conv_Value(lvFields.Items(i).SubItems(2).Text, lv.Type)))
+                    Case "<"
+                        n &= " t." & lv.ShortName & " " & c & " ?"
+
+                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, Conv_Value(lvFields.Items(i).SubItems(2).Text, lv.Type)))
+                End Select
+            Next
+
+            ' If no row holds a complete field, condition and value, nothing is sent to the parent and
+            ' Result is not raised.
+            If n = String.Empty Then Exit Sub
+
+            ' The join can return several t rows for one folder, and GROUP BY f.fld_id reduces the
+            ' result to one row per folder.
+            k = "select f.location,f.descript,f.fld_id,f.visible_id,f.status,f.usr_ste_nm,f.createdate,f.Src_usr_nm from folder f," & cbTables.SelectedValue & " t where f.fld_id=t.fld_id and " & n & " GROUP BY f.fld_id"
+
+            ' mvar_Par is typed Object, so FOrder is resolved at run time. The form passed to New must
+            ' expose a writable FOrder, or the Catch below shows the member error and Result is not
+            ' raised.
             'nastavi connection
             cmd.ActiveConnection = g_ManagerApplication.DB_Connection
             'nastavi sql vo forme 

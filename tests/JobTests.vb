@@ -171,6 +171,7 @@ Public Class JobTests
             Search.Condition(s, 0, "Folder", "Contains", "F1")
             Search.Condition(s, 1, "Given", "More", "1/1/2021")
             Search.Condition(s, 2, "Dose", "Equal", "12")
+            Search.Condition(s, 3, "Dose", "More", "11.6")
             s.btnSearch.PerformClick()
             s.Close()
             Assert.True(s.IsDisposed)

@@ -146,6 +146,10 @@ Public Class RuleTests
             Search.Leave(s)
             Search.Condition(s, 1, "Given", "Less", "soon")
             Assert.Equal({"Wrong type the value must be Numeric", "Wrong type the value must be Date"}, UI.Messages)
+            ' "1-1" passed the check, but it is no number: Search says so.
+            UI.ExpectMessage()
+            s.btnSearch.PerformClick()
+            Assert.Contains("1-1", UI.Messages.Last)
             UI.Finish()
         End Using
     End Sub
