@@ -197,6 +197,8 @@ Public Class SearchForm
                             tbValue.Parent = lvFields
                             tbValue.Font = f
                             tbValue.Visible = True
+                            ' Other types take the TextBox's default length, not a char field's.
+                            tbValue.MaxLength = 32767
                             tbValue.Left = ColonSize
                             tbValue.Top = lvSelFildItem.Bounds.Top
                             tbValue.Height = lvSelFildItem.Bounds.Height

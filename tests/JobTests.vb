@@ -170,6 +170,8 @@ Public Class JobTests
             Search.Table(s, "Medications")
             Search.Condition(s, 0, "Folder", "Contains", "F1")
             Search.Condition(s, 1, "Given", "More", "1/1/2021")
+            ' The date's editor no longer keeps the 24 characters of the Folder field before it.
+            Assert.Equal(32767, s.tbValue.MaxLength)
             Search.Condition(s, 2, "Dose", "Equal", "12")
             Search.Condition(s, 3, "Dose", "More", "11.6")
             s.btnSearch.PerformClick()
