@@ -55,11 +55,11 @@ Public Class frmPathAdv
     End Sub
 
     Private Sub tbPath_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles tbPath.TextChanged
-        ' The tree is rebuilt on every text change, and a path that does not exist keeps OK
-        ' disabled.
+        ' The tree is rebuilt on every text change. A path that does not exist keeps OK disabled,
+        ' except in new-folder mode, where OK creates it.
         Me.tvDir.Nodes.Clear()
         If Not System.IO.Directory.Exists(Me.tbPath.Text) Then
-            Me.btnOK.Enabled = False
+            Me.btnOK.Enabled = Me.FBD.ShowNewFolderButton AndAlso Me.tbPath.Text <> ""
             Exit Sub
         End If
 
@@ -72,12 +72,12 @@ Public Class frmPathAdv
         If strPath.Substring(strPath.Length - 1) <> "\" Then strPath = strPath & "\"
 
         If System.IO.Directory.Exists(strPath) AndAlso System.IO.File.Exists(strPath & "volinfo.dbf") AndAlso System.IO.Directory.Exists(strPath & "database") AndAlso System.IO.Directory.Exists(strPath & "document") Then
-            ' OK is enabled here only for a complete archive, whatever the mode.
+            ' A complete archive enables OK in both modes; any other folder only in new-folder mode.
             Me.btnOK.Enabled = True
             'If it is already an archive, turn on the Archive icon of the first visible node
             n.ImageIndex = 1
         Else
-            Me.btnOK.Enabled = False
+            Me.btnOK.Enabled = Me.FBD.ShowNewFolderButton
             n.ImageIndex = 0
         End If
 
