@@ -83,12 +83,13 @@ Public Class frmWarning
             Dim IDLocation As IDLocation = lv.Tag
             Date1 = MaxDocumentSize(IDLocation.ID, IDLocation.Location)
             FList.Add(IDLocation.ID, Date1)
-            ' Column 5 holds text such as "12MB", which becomes 12 MB in bytes, to compare with the
-            ' free space. An empty value counts as 0.
+            ' Column 5 holds text such as "1.5MB", which becomes 1.5 MB in bytes, to compare with
+            ' the free space. An empty or non-numeric value counts as 0.
+            Len = 0
             If lv.SubItems(5).Text.Replace("MB", "") = "" Then
                 Len = 0
             Else
-                Len = CLng(lv.SubItems(5).Text.Replace("MB", "")) * 1048576
+                Len = CDbl(lv.SubItems(5).Text.Replace("MB", "")) * 1048576
             End If
             VolSize += Len
             If MaxDocSize < Date1 Then MaxDocSize = Date1
