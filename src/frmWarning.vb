@@ -159,7 +159,7 @@ Public Class frmWarning
     Private Sub tbPath_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles tbPath.Validating
         Try
             If Not IO.Directory.Exists(tbPath.Text) Then
-                Dim Dmsg As MsgBoxResult = MsgBox("This folder """ + tbPath.Text + """ does not exist. Would you like to create this folder.", MsgBoxStyle.YesNo Or MsgBoxStyle.Question Or MsgBoxStyle.Critical)
+                Dim Dmsg As MsgBoxResult = MsgBox("This folder """ + tbPath.Text + """ does not exist. Would you like to create this folder.", MsgBoxStyle.YesNo Or MsgBoxStyle.Question)
                 If Dmsg = MsgBoxResult.Yes Then
                     Dim dirInfo As IO.DirectoryInfo = IO.Directory.CreateDirectory(tbPath.Text)
                     If dirInfo Is Nothing Then
