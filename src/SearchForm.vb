@@ -255,7 +255,11 @@ Public Class SearchForm
                 cbFields.DisplayMember = "LongName"
                 cbFields.ValueMember = "ShortName"
             End If
+            rs_t.Close()
+            rs_s.Close()
         Catch ex As Exception
+            If Not rs_t Is Nothing Then rs_t.Close()
+            If Not rs_s Is Nothing Then rs_s.Close()
             MsgBox(ex.Message, MsgBoxStyle.Exclamation + MsgBoxStyle.OKOnly, "Load frm")
         End Try
     End Sub
