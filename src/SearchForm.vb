@@ -312,7 +312,7 @@ Public Class SearchForm
     End Sub
 
     Private Sub cbFields_LostFocus(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cbFields.LostFocus
-        If Not cbFields.Visible Then
+        If cbFields.Visible Then
             lvSelFildItem = Nothing
             cbFields.Visible = False
         End If
