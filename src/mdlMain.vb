@@ -174,8 +174,10 @@ Module mdlMain
 
                 rs.MoveNext()
             End While
+            rs.Close()
             Return FileLong
         Catch ex As Exception
+            If Not rs Is Nothing Then rs.Close()
             MsgBox(ex.ToString, MsgBoxStyle.Critical)
         End Try
         Return -1
