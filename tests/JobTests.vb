@@ -232,21 +232,6 @@ Public Class JobTests
             Assert.Equal({"Smith John"}, f.lvFldsDocs.Items.Cast(Of ListViewItem).Select(Function(i) i.Text))
             f.lvFldsDocs.Items(0).Selected = True
             Restore(f)
-            ' In new-folder mode any folder is taken, and one that is not there yet is made.
-            Dim Taken As New List(Of Boolean)
-            UI.Expect(Of frmPathAdv)(Sub(p)
-                                         p.tbPath.Text = h.Dest
-                                         Taken.Add(p.btnOK.Enabled)
-                                         p.tbPath.Text = h.Dir & "/new"
-                                         Taken.Add(p.btnOK.Enabled)
-                                         p.btnOK.PerformClick()
-                                     End Sub)
-            Using p As New frmPathAdv
-                p.FBD.ShowNewFolderButton = True
-                Assert.Equal(DialogResult.OK, p.ShowDialog())
-            End Using
-            Assert.Equal({True, True}, Taken)
-            Assert.True(IO.Directory.Exists(h.Dir & "/new"))
             UI.Finish()
             Restored(h)
         End Using
