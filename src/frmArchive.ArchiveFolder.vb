@@ -1,9 +1,7 @@
 Imports ADODB
 Imports System.Reflection
 Imports System.IO
-Imports SONETManager.Base
 Imports SONETManager
-Imports SONETManager.DocDocument
 
 Partial Public Class frmArchive
     Inherits Form

@@ -4,8 +4,6 @@ Imports System.Windows.Forms
 Imports System.IO
 Imports ADODB
 Imports SONETManager
-Imports NorviLor.lang_manage
-Imports NorviLor.lang
 Imports Microsoft.Win32.Registry
 Imports Microsoft.VisualBasic
 Partial Public Class frmArchive

@@ -4,9 +4,6 @@ Imports System.IO
 Imports System.Threading
 Imports ADODB
 Imports Microsoft.Win32
-Imports FenraVex.Modules
-Imports Tools
-Imports SO.Internal.Imaging
 
 Partial Public Class frmArchive
     Inherits System.Windows.Forms.Form

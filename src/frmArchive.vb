@@ -1,5 +1,4 @@
 Imports SONETManager
-Imports IniFiles
 Partial Public Class frmArchive
     Inherits System.Windows.Forms.Form
 
