@@ -112,8 +112,8 @@ Partial Public Class frmArchive
 
                 Try
                     FillFolders()
-                    ' Button 4 is enabled only after FillFolders returns.
-                    tbMain.Buttons(4).Enabled = True
+                    ' SelAll is enabled only after FillFolders returns.
+                    SelAll.Enabled = True
                 Catch ex As System.Exception
                 End Try
 

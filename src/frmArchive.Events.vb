@@ -35,15 +35,15 @@ Partial Public Class frmArchive
 
         FlashCount = 0
 
-        ' The starting state shows only buttons 6 and 7, the same as after Start Over.
-        tbMain.Buttons(0).Visible = False
-        tbMain.Buttons(1).Visible = False
-        tbMain.Buttons(2).Visible = False
-        tbMain.Buttons(3).Visible = False
-        tbMain.Buttons(4).Visible = False
-        tbMain.Buttons(5).Visible = False
-        tbMain.Buttons(6).Visible = True
-        tbMain.Buttons(7).Visible = True
+        ' The starting state shows only Archive and Restore, the same as after Start Over.
+        tbbL.Visible = False
+        tbbA.Visible = False
+        tbbLog.Visible = False
+        tbbList.Visible = False
+        SelAll.Visible = False
+        tbbS1.Visible = False
+        tbbArchive.Visible = True
+        tbbRestore.Visible = True
 
         ' Open the "SOFTWARE" registry key. 
         RKey = Registry.CurrentUser.OpenSubKey("Software\MiteRen", True)
@@ -523,14 +523,14 @@ Partial Public Class frmArchive
         tvVols.Nodes.Clear()
         btnOK.Visible = False
 
-        tbMain.Buttons(0).Visible = False
-        tbMain.Buttons(1).Visible = False
-        tbMain.Buttons(2).Visible = False
-        tbMain.Buttons(3).Visible = False
-        tbMain.Buttons(4).Visible = False
-        tbMain.Buttons(5).Visible = False
-        tbMain.Buttons(6).Visible = True
-        tbMain.Buttons(7).Visible = True
+        tbbL.Visible = False
+        tbbA.Visible = False
+        tbbLog.Visible = False
+        tbbList.Visible = False
+        SelAll.Visible = False
+        tbbS1.Visible = False
+        tbbArchive.Visible = True
+        tbbRestore.Visible = True
         lblDirections.Text = "'Archive to volume' or 'Restore from volume'?"
         tbMain.Height = 60
     End Sub

@@ -429,8 +429,8 @@ Partial Public Class frmArchive
                 btnOK.Text = "Archive"
                 btnOK.Visible = True
                 btnOK.Enabled = False
-                ' Index 4 is the SelAll button; it stays disabled in archive mode.
-                tbMain.Buttons(4).Enabled = False
+                ' SelAll stays disabled in archive mode.
+                SelAll.Enabled = False
 
                 tvVols.Tag = Nothing
 
@@ -453,7 +453,7 @@ Partial Public Class frmArchive
                 btnOK.Text = "Archive"
                 btnOK.Visible = True
                 btnOK.Enabled = False
-                tbMain.Buttons(4).Enabled = False
+                SelAll.Enabled = False
 
                 tvVols.Tag = Nothing
 
@@ -490,13 +490,12 @@ Partial Public Class frmArchive
 
                 If lvFldsDocs.Items.Count > 0 Then
                     lblDirections.Text = "Select the patient folders to archive, then click 'Archive'"
-                    ' Indexes 6 and 7 are Archive and Restore; they are hidden once a mode is
-                    ' chosen.
-                    tbMain.Buttons(6).Visible = False
-                    tbMain.Buttons(7).Visible = False
-                    ' Indexes 0 and 1 are Locate Folder and Advance Search, the two archive searches.
-                    tbMain.Buttons(0).Visible = True
-                    tbMain.Buttons(1).Visible = True
+                    ' Archive and Restore are hidden once a mode is chosen.
+                    tbbArchive.Visible = False
+                    tbbRestore.Visible = False
+                    ' tbbL and tbbA are Locate Folder and Advance Search, the two archive searches.
+                    tbbL.Visible = True
+                    tbbA.Visible = True
                     tbMain.Height = 60
                 Else
                     lblDirections.Text = "No patient folders found to archive, try again"
@@ -504,11 +503,11 @@ Partial Public Class frmArchive
 
             Case "nRestore"
                 lblDirections.Text = "Restore from 'Archive Log' or from 'Archive Volume'?"
-                tbMain.Buttons(6).Visible = False
-                tbMain.Buttons(7).Visible = False
-                ' Indexes 2 and 3 are Archive Log and Archive Volume, the two restore sources.
-                tbMain.Buttons(2).Visible = True
-                tbMain.Buttons(3).Visible = True
+                tbbArchive.Visible = False
+                tbbRestore.Visible = False
+                ' tbbLog and tbbList are Archive Log and Archive Volume, the two restore sources.
+                tbbLog.Visible = True
+                tbbList.Visible = True
 
         End Select
 
