@@ -192,8 +192,8 @@ Partial Public Class frmArchive
 
                     If rsDOC.EOF Then
                         rsSource = New Recordset
-                        ' Option 2 opens XDOC as a table so new rows can be appended.
-                        rsSource.Open("XDOC", ArchiveInfo.cnArchive, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, 2)
+                        ' adCmdTable opens XDOC as a table so new rows can be appended.
+                        rsSource.Open("XDOC", ArchiveInfo.cnArchive, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, CommandTypeEnum.adCmdTable)
                         If CopyDoc(rsSource, g_ManagerApplication.DB_Connection, aDoc.Doc_id, Log) Then
                             ' The archive record is added only when the XDOC row was actually
                             ' copied. A failure there, in the archive record, or in copying the

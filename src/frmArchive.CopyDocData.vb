@@ -306,9 +306,9 @@ Partial Public Class frmArchive
             ' so archiving several documents of one template adds the definition once.
             If Rs.EOF Then
                 RsTo = New ADODB.Recordset
-                ' Options 2 opens FORMDEF as a table. The keyset cursor and optimistic locking
+                ' adCmdTable opens FORMDEF as a table. The keyset cursor and optimistic locking
                 ' make the recordset updatable for adding rows.
-                RsTo.Open("FORMDEF", DBTo, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, 2)
+                RsTo.Open("FORMDEF", DBTo, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, CommandTypeEnum.adCmdTable)
                 ' The definition is read from DBFrom, the side the document comes from. A failed
                 ' copy fails the document.
                 If Not CopyForm(RsTo, DBFrom, TemplateID, Log) Then
@@ -343,7 +343,7 @@ Partial Public Class frmArchive
 
                 If Not Rs.EOF Then
                     RsTo = New ADODB.Recordset
-                    RsTo.Open(strTable, DBTo, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, 2)
+                    RsTo.Open(strTable, DBTo, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, CommandTypeEnum.adCmdTable)
                     RsTo.AddNew()
                     ' Every source column is copied by name. The target table must have each of
                     ' these columns, or the assignment throws and the method returns False
