@@ -1,8 +1,8 @@
 Public Class aDocument
     Inherits SONETManager.Document
-    Public AvrDocSize As Int64 = 0
+    Public DocSize As Int64 = 0
     ''' <summary>
-    ''' Sets members inherited from Document; AvrDocSize stays 0.
+    ''' Sets members inherited from Document; DocSize stays 0.
     ''' </summary>
     Sub New(ByVal Doc_id As String, ByVal Fld_id As String, ByVal Location As String)
         Me.Location = Location

@@ -140,15 +140,15 @@ Partial Public Class frmArchive
             oComm.CommandText = "select * from XDOC where FLD_ID=?"
             oComm.Parameters.Append(oComm.CreateParameter("FLD_ID", ADODB.DataTypeEnum.adChar, ParameterDirectionEnum.adParamInput, 24, Fld_id))
             rs = oComm.Execute
-            Dim FileSize As Long
+            Dim Budget As Long
             Dim ArchiveDirSize As Long
             ' Budget is the limit minus what the archive folder already holds. For example, a
             ' limit of 100 MB with 60 MB present leaves 40 MB: a 30 MB file fits, then a 15 MB
             ' file does not.
-            FileSize = DestSize
-            If FileSize > 0 Then
+            Budget = DestSize
+            If Budget > 0 Then
                 ArchiveDirSize = GetDirectorySize(ArchiveInfo.ArchFullPath)
-                FileSize = FileSize - ArchiveDirSize
+                Budget = Budget - ArchiveDirSize
             End If
 
             frProgres.pb.Maximum = rs.RecordCount
@@ -160,12 +160,12 @@ Partial Public Class frmArchive
                 ada.Location = StrNull(rs.Fields("LOCATION").Value)
                 ' File sizes are read only when a limit is set. LOCATION is tried first as a full
                 ' path, then relative to the folder's directory under DocPath.
-                If FileSize > 0 Then
+                If Budget > 0 Then
                     If StrNull(rs.Fields("LOCATION").Value) <> "" Then
                         If File.Exists(StrNull(rs.Fields("LOCATION").Value)) Then
-                            ada.AvrDocSize = GetDocSize(StrNull(rs.Fields("LOCATION").Value))
+                            ada.DocSize = GetDocSize(StrNull(rs.Fields("LOCATION").Value))
                         Else
-                            ada.AvrDocSize = GetDocSize(DocPath & Fld_location & "\" & StrNull(rs.Fields("LOCATION").Value))
+                            ada.DocSize = GetDocSize(DocPath & Fld_location & "\" & StrNull(rs.Fields("LOCATION").Value))
                         End If
                     End If
                 End If
@@ -184,7 +184,7 @@ Partial Public Class frmArchive
 
                 ' A document is archived only if its size is strictly below the remaining budget.
                 ' A budget of 0 means no limit, so every document passes.
-                If Not (FileSize <> 0 AndAlso FileSize - aDoc.AvrDocSize <= 0) Then
+                If Not (Budget <> 0 AndAlso Budget - aDoc.DocSize <= 0) Then
                     oCommDOC.Parameters.Item("DOC_ID").Value = aDoc.Doc_id
                     rsDOC = oCommDOC.Execute
 
@@ -211,7 +211,7 @@ Partial Public Class frmArchive
                             rsSource.Close()
                             Return False
                         End If
-                        FileSize = FileSize - aDoc.AvrDocSize
+                        Budget = Budget - aDoc.DocSize
                         rsSource.Close()
                         rsSource = Nothing
                     Else
@@ -237,7 +237,7 @@ Partial Public Class frmArchive
                     ' taken nothing of its budget yet, no fresh volume can hold what is left, and
                     ' the folder fails.
                     If i >= arDocs.Count Then
-                        If NewVolume AndAlso FileSize = DestSize - ArchiveDirSize Then
+                        If NewVolume AndAlso Budget = DestSize - ArchiveDirSize Then
                             Log.SelectionColor = Color.Red
                             Log.AppendText("Error: Document " & aDoc.Descript & " does not fit an empty volume" & vbCrLf)
                             Return False
@@ -261,10 +261,10 @@ Partial Public Class frmArchive
                             Return False
                         End If
 
-                        FileSize = DestSize
-                        If FileSize > 0 Then
+                        Budget = DestSize
+                        If Budget > 0 Then
                             ArchiveDirSize = GetDirectorySize(ArchiveInfo.ArchFullPath)
-                            FileSize = FileSize - ArchiveDirSize
+                            Budget = Budget - ArchiveDirSize
                         End If
                         i = 0
                         ' The lookup command is rebuilt against ArchiveInfo.cnArchive for the new

@@ -12,7 +12,7 @@ Partial Public Class frmArchive
 
 #Region "String Object Manipulation"
     Public Function ArcVolRecord(ByVal ArchiveInfo As ArchiveInfo, ByVal Descript As String, ByVal LogName As String) As Boolean
-        Dim aRcConn As ADODB.Connection = Nothing
+        Dim cnVolume As ADODB.Connection = Nothing
         Try
             Dim Rs As Recordset
             Dim Arc_date As Date
@@ -40,16 +40,16 @@ Partial Public Class frmArchive
             Rs.Close()
             'open the dbf files of the volume and add the volume information
 
-            aRcConn = New ADODB.Connection
+            cnVolume = New ADODB.Connection
             ' SourceDB is the volume folder, so each DBF file there opens as a table; Deleted=Yes
             ' hides rows marked deleted.
-            aRcConn.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & ArchiveInfo.ArchFullPath & ";SourceType=DBF;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;", "", "", -1)
+            cnVolume.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & ArchiveInfo.ArchFullPath & ";SourceType=DBF;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;", "", "", -1)
             Rs = Nothing
             Rs = New Recordset
 
             ' The ARCVOL row is already saved here, so an exception from now on leaves a central
             ' record with no VOLINFO row, and the result is False.
-            Rs.Open("VOLINFO", aRcConn, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, CommandTypeEnum.adCmdTable)
+            Rs.Open("VOLINFO", cnVolume, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, CommandTypeEnum.adCmdTable)
             Rs.AddNew()
             Rs.Fields("VOL_ID").Value = ArchiveInfo.ArchiveVolID
             Rs.Fields("DESCRIPT").Value = Descript
@@ -61,42 +61,42 @@ Partial Public Class frmArchive
             Rs.Fields("TIME").Value = Arc_date.ToString("HH:mm:ss")
             Rs.Update()
             Rs.Close()
-            aRcConn.Close()
-            aRcConn = Nothing
+            cnVolume.Close()
+            cnVolume = Nothing
             Return True
         Catch ex As Exception
-            If aRcConn IsNot Nothing Then aRcConn.Close()
+            If cnVolume IsNot Nothing Then cnVolume.Close()
         End Try
         Return False
     End Function
     Public Function AddArcDat(ByVal ArchiveInfo As ArchiveInfo, ByVal Fld_id As String, ByVal Doc_id As String) As Boolean
-        Dim aRcConn As ADODB.Connection = Nothing
-        Dim ARcRs As ADODB.Recordset 'Recordset for archive history information file
+        Dim cnVolume As ADODB.Connection = Nothing
+        Dim rsVolDat As ADODB.Recordset 'Recordset for archive history information file
         Dim cmd As New ADODB.Command
         Dim Rs As New Recordset
         Try
-            aRcConn = New ADODB.Connection
-            aRcConn.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & ArchiveInfo.ArchFullPath & ";SourceType=DBF;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;", "", "", -1)
-            ARcRs = New Recordset
-            ARcRs.Open("VOLDAT", aRcConn, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, CommandTypeEnum.adCmdTable)
-            ARcRs.AddNew()
+            cnVolume = New ADODB.Connection
+            cnVolume.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & ArchiveInfo.ArchFullPath & ";SourceType=DBF;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;", "", "", -1)
+            rsVolDat = New Recordset
+            rsVolDat.Open("VOLDAT", cnVolume, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, CommandTypeEnum.adCmdTable)
+            rsVolDat.AddNew()
             'Record of the selected folder
             cmd.ActiveConnection = g_ManagerApplication.DB_Connection
             ' The parameter is fixed-width adChar of 24 characters.
             cmd.Parameters.Append(cmd.CreateParameter("FLD_ID", DataTypeEnum.adChar, ParameterDirectionEnum.adParamInput, 24, Fld_id))
             cmd.CommandText = "select * from FOLDER where FLD_ID=?"
-            Dim rSt As ADODB.Recordset = cmd.Execute
+            Dim rsSource As ADODB.Recordset = cmd.Execute
             Rs.Open("ARCDAT", g_ManagerApplication.DB_Connection, CursorTypeEnum.adOpenKeyset, LockTypeEnum.adLockOptimistic, CommandTypeEnum.adCmdTable)
             Rs.AddNew()
             ' With no matching folder, vol_id and the folder fields stay unset on the new ARCDAT
             ' row.
-            If Not rSt.EOF Then
+            If Not rsSource.EOF Then
                 Rs.Fields("vol_id").Value = ArchiveInfo.ArchiveVolID
-                Rs.Fields("fld_id").Value = rSt.Fields("FLD_ID").Value
-                Rs.Fields("fld_desc").Value = rSt.Fields("descript").Value
+                Rs.Fields("fld_id").Value = rsSource.Fields("FLD_ID").Value
+                Rs.Fields("fld_desc").Value = rsSource.Fields("descript").Value
                 ' Cut to the column width, e.g. a 30-character visible id in a 20-wide column
                 ' keeps its first 20 characters.
-                Rs.Fields("fld_vis_id").Value = Strings.Left(CStr(rSt.Fields("visible_id").Value), Rs.Fields("fld_vis_id").DefinedSize)
+                Rs.Fields("fld_vis_id").Value = Strings.Left(CStr(rsSource.Fields("visible_id").Value), Rs.Fields("fld_vis_id").DefinedSize)
             End If
             'Record of the selected document
             cmd = Nothing
@@ -104,34 +104,34 @@ Partial Public Class frmArchive
             cmd.ActiveConnection = g_ManagerApplication.DB_Connection
             cmd.Parameters.Append(cmd.CreateParameter("DOC_ID", DataTypeEnum.adChar, ParameterDirectionEnum.adParamInput, 24, Doc_id))
             cmd.CommandText = "select * from XDOC where DOC_ID=?"
-            rSt = cmd.Execute
-            If Not rSt.EOF Then
-                Rs.Fields("doc_id").Value = rSt.Fields("DOC_ID").Value
-                Rs.Fields("doc_desc").Value = rSt.Fields("descript").Value
+            rsSource = cmd.Execute
+            If Not rsSource.EOF Then
+                Rs.Fields("doc_id").Value = rsSource.Fields("DOC_ID").Value
+                Rs.Fields("doc_desc").Value = rsSource.Fields("descript").Value
             Else
                 Rs.Fields("doc_id").Value = ""
                 Rs.Fields("doc_desc").Value = ""
             End If
 
             ' VOLDAT receives a copy of the values built on the ARCDAT row.
-            If Not ARcRs.EOF Then
-                ARcRs.Fields("vol_id").Value = Rs.Fields("vol_id").Value
-                ARcRs.Fields("fld_id").Value = Rs.Fields("fld_id").Value
-                ARcRs.Fields("fld_desc").Value = Rs.Fields("fld_desc").Value
-                ARcRs.Fields("fld_vis_id").Value = Rs.Fields("fld_vis_id").Value
-                ARcRs.Fields("doc_id").Value = Rs.Fields("doc_id").Value
-                ARcRs.Fields("doc_desc").Value = Rs.Fields("doc_desc").Value
+            If Not rsVolDat.EOF Then
+                rsVolDat.Fields("vol_id").Value = Rs.Fields("vol_id").Value
+                rsVolDat.Fields("fld_id").Value = Rs.Fields("fld_id").Value
+                rsVolDat.Fields("fld_desc").Value = Rs.Fields("fld_desc").Value
+                rsVolDat.Fields("fld_vis_id").Value = Rs.Fields("fld_vis_id").Value
+                rsVolDat.Fields("doc_id").Value = Rs.Fields("doc_id").Value
+                rsVolDat.Fields("doc_desc").Value = Rs.Fields("doc_desc").Value
             End If
             ' VOLDAT is saved before ARCDAT, so a failure in between leaves only the volume copy.
-            ARcRs.Update()
-            ARcRs.Close()
+            rsVolDat.Update()
+            rsVolDat.Close()
             Rs.Update()
             Rs.Close()
-            aRcConn.Close()
+            cnVolume.Close()
             Return True
 
         Catch ex As Exception
-            If aRcConn IsNot Nothing Then aRcConn.Close()
+            If cnVolume IsNot Nothing Then cnVolume.Close()
         End Try
         Return False
     End Function

@@ -200,18 +200,18 @@ Partial Public Class frmArchive
         End Try
         Return False
     End Function
-    Public Sub DoSafeUpdate(ByVal mFieldNameAndValue As MemoFieldNameAndValue, ByRef abc As ADODB.Connection, ByVal DOC_ID As String)
+    Public Sub DoSafeUpdate(ByVal mFieldNameAndValue As MemoFieldNameAndValue, ByRef DBTo As ADODB.Connection, ByVal DOC_ID As String)
         Dim str As String
         Dim msg As String = mFieldNameAndValue.Value
         Dim msgLength As Integer = msg.Length
         Dim amount As Integer
         str = "UPDATE " & mFieldNameAndValue.tName & " SET " & mFieldNameAndValue.Name & " = '' WHERE doc_id=[" & sanitize(DOC_ID) & "]"
-        abc.Execute(str)
+        DBTo.Execute(str)
         Dim t As Integer = 0
         While t < msgLength
             amount = determineIncrementAmount(t, msgLength)
             str = "UPDATE " & mFieldNameAndValue.tName & " SET " & mFieldNameAndValue.Name & "=" & mFieldNameAndValue.Name & "+[" & sanitize(msg.Substring(t, amount)) & "] WHERE doc_id=[" & sanitize(DOC_ID) & "]"
-            abc.Execute(str)
+            DBTo.Execute(str)
             t += amount
         End While
     End Sub

@@ -84,25 +84,25 @@ Partial Public Class frmArchive
 #End Region
 #Region "SECTION TWO: CopyTable"
     Private Function CopyCTriageDoc(ByVal Action As String, ByVal ArchivePath As String, ByVal FLD_ID As String, ByVal DOC_ID As String, ByRef Log As RichTextBox) As Boolean
-        Dim DestPath As String = ""
-        Dim SourcePath As String = ""
+        Dim PathFrom As String = ""
+        Dim PathTo As String = ""
         Dim cmData As New ADODB.Command
         Dim Fld As ADODB.Field
         Dim rsTabeData, rsData As ADODB.Recordset
         Dim rsData2 As ADODB.Recordset = Nothing
         Dim RecCount As Integer
-        Dim DBtoArhive As New ADODB.Connection
-        Dim DBtoDB As New ADODB.Connection
+        Dim DBTo As New ADODB.Connection
+        Dim DBFrom As New ADODB.Connection
         Dim TableName As String
         Dim listOfFiles As New ArrayList
         Try
             If Action = "ARCHIVE" Then
-                SourcePath = ArchivePath & "database\ctriage\"
-                DestPath = DBPath & "ctriage\"
+                PathTo = ArchivePath & "database\ctriage\"
+                PathFrom = DBPath & "ctriage\"
             End If
             If Action = "RESTORE" Then
-                SourcePath = DBPath & "ctriage\"
-                DestPath = ArchivePath & "database\ctriage\"
+                PathTo = DBPath & "ctriage\"
+                PathFrom = ArchivePath & "database\ctriage\"
             End If
 
             ' This list must stay the same as the one in DeleteTriage, so that archive,
@@ -122,28 +122,28 @@ Partial Public Class frmArchive
             listOfFiles.Add("trnupd")
 
             ' Create directory if it does not exists
-            If Not Directory.Exists(SourcePath) Then
-                Directory.CreateDirectory(SourcePath)
+            If Not Directory.Exists(PathTo) Then
+                Directory.CreateDirectory(PathTo)
             End If
 
             ' Open database
             If btnOK.Tag = "ARCHIVE" Then
-                DBtoArhive.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & SourcePath & ";SourceType=DBF;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;")
-                DBtoDB.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & DestPath & "ctriage.dbc;SourceType=DBC;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;")
+                DBTo.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & PathTo & ";SourceType=DBF;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;")
+                DBFrom.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & PathFrom & "ctriage.dbc;SourceType=DBC;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;")
             End If
             If btnOK.Tag = "RESTORE" Then
-                DBtoArhive.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & SourcePath & "ctriage.dbc;SourceType=DBC;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;")
-                DBtoDB.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & DestPath & ";SourceType=DBF;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;")
+                DBTo.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & PathTo & "ctriage.dbc;SourceType=DBC;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;")
+                DBFrom.Open("Driver={Microsoft Visual FoxPro Driver};UID=;PWD=;SourceDB=" & PathFrom & ";SourceType=DBF;Exclusive=No;BackgroundFetch=Yes;Collate=Machine;Null=No;Deleted=Yes;")
             End If
 
             ' Create tables
             For Each TableName In listOfFiles
                 ' Tables are created before any copying because the keyset recordset opened in
-                ' the copy loop needs the target table to exist. Structure is read from DBtoDB
-                ' and the file is written under SourcePath.
-                If Not CreateTable(DBtoDB, DBtoArhive, SourcePath, TableName) Then
-                    DBtoArhive.Close()
-                    DBtoDB.Close()
+                ' the copy loop needs the target table to exist. Structure is read from DBFrom
+                ' and the file is written under PathTo.
+                If Not CreateTable(DBFrom, DBTo, PathTo, TableName) Then
+                    DBTo.Close()
+                    DBFrom.Close()
                     Return False
                 End If
             Next
@@ -155,7 +155,7 @@ Partial Public Class frmArchive
                 ' again to a used Command raises a "Parameter already exists" error.
                 cmData = Nothing
                 cmData = New ADODB.Command
-                cmData.ActiveConnection = DBtoArhive
+                cmData.ActiveConnection = DBTo
                 ' Both IDs are sent as fixed-length 24-character values. The same widths are
                 ' used in DeleteTriage and DeleteSOFormDoc.
                 cmData.Parameters.Append(cmData.CreateParameter("DOC_ID", ADODB.DataTypeEnum.adChar, ADODB.ParameterDirectionEnum.adParamInput, 24, DOC_ID))
@@ -168,14 +168,14 @@ Partial Public Class frmArchive
 
                     cmData = Nothing
                     cmData = New ADODB.Command
-                    cmData.ActiveConnection = DBtoDB
+                    cmData.ActiveConnection = DBFrom
                     cmData.Parameters.Append(cmData.CreateParameter("DOC_ID", ADODB.DataTypeEnum.adChar, ADODB.ParameterDirectionEnum.adParamInput, 24, DOC_ID))
                     cmData.Parameters.Append(cmData.CreateParameter("FLD_ID", ADODB.DataTypeEnum.adChar, ADODB.ParameterDirectionEnum.adParamInput, 24, FLD_ID))
                     cmData.CommandText = "select * from " & TableName & " where DOC_ID=? and FLD_ID=?"
                     rsData = cmData.Execute
                     If Not rsData.EOF Then
                         rsData2 = New ADODB.Recordset
-                        rsData2.Open(TableName, DBtoArhive, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic, ADODB.CommandTypeEnum.adCmdTable)
+                        rsData2.Open(TableName, DBTo, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic, ADODB.CommandTypeEnum.adCmdTable)
                         RecCount = 0
                         While rsData.EOF = False
                             rsData2.AddNew()
@@ -202,8 +202,8 @@ Partial Public Class frmArchive
                 End If
                 Log.AppendText(vbTab & TableName & ": successfully copied" & RecCount & "Records" & vbNewLine)
             Next
-            DBtoArhive.Close()
-            DBtoDB.Close()
+            DBTo.Close()
+            DBFrom.Close()
             Return True
         Catch ex As Exception
             Log.SelectionColor = Color.Red
@@ -457,7 +457,7 @@ Partial Public Class frmArchive
         ' Setting progress bar
         TSPB.Maximum = FldSizeArray.Count
         TSPB.Visible = True
-        Dim IDLocation As IDLocation
+        Dim idl As IDLocation
         Dim lvitem As ListViewItem
         Dim FldSize As Long
         Dim Count, Inc As Integer
@@ -466,7 +466,7 @@ Partial Public Class frmArchive
         Inc = 0
 
         ' Getting field Document Size
-        For Each IDLocation In FldSizeArray
+        For Each idl In FldSizeArray
 
             ' The flag is read once per document, so a stop request takes effect after the
             ' current size is computed. The progress bar is reset in both cases.
@@ -474,10 +474,10 @@ Partial Public Class frmArchive
                 Exit For
             End If
 
-            FldSize = DocumentsSize(IDLocation.ID, IDLocation.Location)
+            FldSize = DocumentsSize(idl.ID, idl.Location)
             ' List items must be keyed by document ID. The size goes in the sixth column, so
             ' each item needs at least six sub-items.
-            lvitem = lvFldsDocs.Items.Item(IDLocation.ID)
+            lvitem = lvFldsDocs.Items.Item(idl.ID)
             If FldSize > 0 Then
                 ' Bytes are shown in megabytes. For example, 1,572,864 bytes gives "1.5MB" and
                 ' 5,242,880 bytes gives "5.0MB". A size of zero leaves the column unchanged.
@@ -516,7 +516,7 @@ Partial Public Class frmArchive
         frAdvFilter = Nothing
     End Sub
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStartOver.Click
+    Private Sub btnStartOver_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnStartOver.Click
         ' This resets the form to the same state that Load sets up.
         tbMain.Height = 60
         lvFldsDocs.Items.Clear()

@@ -168,12 +168,12 @@ Partial Public Class frmArchive
                     Dim ArchiveLocation As String
                     Dim ArchiveID As String
                     Dim ArchiveSize As Long
-                    Dim Arch As frmWarning
-                    Arch = New frmWarning
-                    If Arch.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-                        ArchiveLocation = Arch.fLocation
-                        ArchiveSize = Arch.cbArchiveSize.SelectedValue
-                        ArchiveID = Arch.tbName.Text
+                    Dim frWarning As frmWarning
+                    frWarning = New frmWarning
+                    If frWarning.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
+                        ArchiveLocation = frWarning.fLocation
+                        ArchiveSize = frWarning.cbArchiveSize.SelectedValue
+                        ArchiveID = frWarning.tbName.Text
 
                         ' After a successful archive the list is cleared and the button hidden, so
                         ' the same selection cannot be archived twice.
@@ -182,10 +182,10 @@ Partial Public Class frmArchive
                             btnOK.Visible = False
                         End If
                     End If
-                    Arch.Dispose()
+                    frWarning.Dispose()
                 Case "RESTORE"
-                    Dim Fld As New frmFldList(FldArr)
-                    If Fld.ShowDialog = Windows.Forms.DialogResult.OK Then
+                    Dim frFldList As New frmFldList(FldArr)
+                    If frFldList.ShowDialog = Windows.Forms.DialogResult.OK Then
                         Dim RestoreLocation As String
                         ' With no node selected, the first volume node is used, so the tree must
                         ' hold at least one node here.
@@ -245,8 +245,8 @@ Partial Public Class frmArchive
         Dim Log As New RichTextBox
         Dim cn As Connection
         Dim DBLocation As String
-        Dim LF As frmLog
-        LF = New frmLog
+        Dim frLog As frmLog
+        frLog = New frmLog
         Dim ID As IDLocation
         DBLocation = Location & "database\"
         ' Location must end with a backslash, because the file and folder names are appended
@@ -295,8 +295,8 @@ Partial Public Class frmArchive
                             frProgres.Close()
                             frProgres = Nothing
 
-                            LF.RT = Log
-                            LF.ShowDialog()
+                            frLog.RT = Log
+                            frLog.ShowDialog()
                             btnStartOver.PerformClick()
                             Return False
                         End If
@@ -304,8 +304,8 @@ Partial Public Class frmArchive
                         cn.Close()
                         frProgres.Close()
                         frProgres = Nothing
-                        LF.RT = Log
-                        LF.ShowDialog()
+                        frLog.RT = Log
+                        frLog.ShowDialog()
                         btnStartOver.PerformClick()
                         Return False
                     End If
@@ -314,8 +314,8 @@ Partial Public Class frmArchive
                 frProgres.Close()
                 frProgres = Nothing
 
-                LF.RT = Log
-                LF.ShowDialog()
+                frLog.RT = Log
+                frLog.ShowDialog()
 
                 btnStartOver.PerformClick()
                 Return True

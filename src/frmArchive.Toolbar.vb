@@ -339,23 +339,23 @@ Partial Public Class frmArchive
                 btnOK.Visible = False
                 btnOK.Enabled = False
 
-                Dim FBD As frmPathAdv, Dir As String = ""
-                ' If the key is missing, Dir stays "" and the dialog opens with no preselected
-                ' path. If the key exists without the value, "c:\" is used.
+                Dim frPath As frmPathAdv, LastArchivePath As String = ""
+                ' If the key is missing, LastArchivePath stays "" and the dialog opens with no
+                ' preselected path. If the key exists without the value, "c:\" is used.
                 Dim RegKey = Registry.CurrentUser.OpenSubKey("Software\Second Opinion\Archive")
                 If Not RegKey Is Nothing Then
-                    Dir = RegKey.GetValue("LastArchiveLocation", "c:\")
+                    LastArchivePath = RegKey.GetValue("LastArchiveLocation", "c:\")
                     RegKey.Close()
                 End If
 
-                FBD = New frmPathAdv
-                FBD.FBD.RootFolder = Environment.SpecialFolder.MyComputer
-                FBD.FBD.ShowNewFolderButton = False
-                FBD.FBD.SelectedPath = Dir
-                FBD.lblMsg.Text = "Insert the volume into:"
-                If FBD.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
-                    Dim Path As String = FBD.tbPath.Text
-                    FBD.Dispose()
+                frPath = New frmPathAdv
+                frPath.FBD.RootFolder = Environment.SpecialFolder.MyComputer
+                frPath.FBD.ShowNewFolderButton = False
+                frPath.FBD.SelectedPath = LastArchivePath
+                frPath.lblMsg.Text = "Insert the volume into:"
+                If frPath.ShowDialog(Me) = Windows.Forms.DialogResult.OK Then
+                    Dim Path As String = frPath.tbPath.Text
+                    frPath.Dispose()
 
                     ' Keeps a trailing backslash so the stored location and the catalogue path
                     ' have the same form, e.g. "D:\Vol" becomes "D:\Vol\".
@@ -392,7 +392,7 @@ Partial Public Class frmArchive
                         lblDirections.Text = "Unable to locate volume, try again"
                     End If
                 Else
-                    FBD.Dispose()
+                    frPath.Dispose()
                 End If
 
             Case "RESTORE"
@@ -519,50 +519,50 @@ Partial Public Class frmArchive
     ''' </summary>
     Private Sub ShowVolList()
         Dim cmd As New ADODB.CommandClass, rs As Recordset, trn As TreeNode, _
-            MSG As String = "", tnAll As TreeNode, Log As String = ""
+            VolLocation As String = "", tnVol As TreeNode, Log As String = ""
 
         Try
             cmd.ActiveConnection = g_ManagerApplication.DB_Connection
-            tnAll = tvVols.Nodes.Add("All")
+            tnVol = tvVols.Nodes.Add("All")
             ' "ALL" is the ID that ShowVolFldList checks to list every volume in the log.
-            tnAll.Tag = New IDLocation("ALL", "")
+            tnVol.Tag = New IDLocation("ALL", "")
             cmd.CommandText = "select * from ARCVOL"
             rs = cmd.Execute()
 
             While Not rs.EOF
-                MSG = ""
+                VolLocation = ""
                 Log = ""
-                tnAll = tvVols.Nodes.Add(rs.Fields("VOL_ID").Value.ToString.Trim, StrNull(rs.Fields("DESCRIPT").Value.ToString.Trim) & ", " & StrNull(rs.Fields("VOL_NAME").Value.ToString.Trim) & ", " & StrNull(rs.Fields("VOL_SET").Value.ToString.Trim))
-                MSG = StrNull(rs.Fields("LOCATION").Value.ToString.Trim)
+                tnVol = tvVols.Nodes.Add(rs.Fields("VOL_ID").Value.ToString.Trim, StrNull(rs.Fields("DESCRIPT").Value.ToString.Trim) & ", " & StrNull(rs.Fields("VOL_NAME").Value.ToString.Trim) & ", " & StrNull(rs.Fields("VOL_SET").Value.ToString.Trim))
+                VolLocation = StrNull(rs.Fields("LOCATION").Value.ToString.Trim)
                 ' Log is a file name only; it is resolved under DocPath & "logs\" below.
                 Log = StrNull(rs.Fields("LOGPATH").Value)
-                tnAll.Tag = New IDLocation(CType(rs.Fields("VOL_ID").Value, String), MSG)
+                tnVol.Tag = New IDLocation(CType(rs.Fields("VOL_ID").Value, String), VolLocation)
 
-                trn = tnAll.Nodes.Add("Created by: " & StrNull(rs.Fields("USR_NM").Value))
+                trn = tnVol.Nodes.Add("Created by: " & StrNull(rs.Fields("USR_NM").Value))
                 ' Child nodes share the volume's tag, so selecting any detail line selects that
                 ' volume.
-                trn.Tag = tnAll.Tag
-                trn = tnAll.Nodes.Add("Date: " & StrNull(rs.Fields("DATE").Value) & " " & StrNull(rs.Fields("TIME").Value))
-                trn.Tag = tnAll.Tag
+                trn.Tag = tnVol.Tag
+                trn = tnVol.Nodes.Add("Date: " & StrNull(rs.Fields("DATE").Value) & " " & StrNull(rs.Fields("TIME").Value))
+                trn.Tag = tnVol.Tag
 
                 ' A missing location folder or log file is shown in red but still listed, so the
                 ' volume can be identified.
-                If Directory.Exists(MSG) Then
-                    trn = tnAll.Nodes.Add("Locate: " & MSG)
-                    trn.Tag = tnAll.Tag
+                If Directory.Exists(VolLocation) Then
+                    trn = tnVol.Nodes.Add("Locate: " & VolLocation)
+                    trn.Tag = tnVol.Tag
                 Else
-                    trn = tnAll.Nodes.Add("Locate: " & MSG)
+                    trn = tnVol.Nodes.Add("Locate: " & VolLocation)
                     trn.ForeColor = Color.Red
-                    trn.Tag = tnAll.Tag
+                    trn.Tag = tnVol.Tag
                 End If
 
                 If File.Exists(DocPath & "logs\" & Log) Then
-                    trn = tnAll.Nodes.Add("Log: " & Log)
-                    trn.Tag = tnAll.Tag
+                    trn = tnVol.Nodes.Add("Log: " & Log)
+                    trn.Tag = tnVol.Tag
                 Else
-                    trn = tnAll.Nodes.Add("Log: " & Log)
+                    trn = tnVol.Nodes.Add("Log: " & Log)
                     trn.ForeColor = Color.Red
-                    trn.Tag = tnAll.Tag
+                    trn.Tag = tnVol.Tag
                 End If
 
                 rs.MoveNext()

@@ -76,24 +76,24 @@ Public Class frmWarning
         ' loading.
         On Error Resume Next
         Dim lv As ListViewItem
-        Dim Date1 As Long
-        Dim Len As Long
+        Dim DocSize As Long
+        Dim FldSize As Long
         For Each lv In ParentForm.lvFldsDocs.SelectedItems
             lvFlds.Items.Add(lv.Clone())
-            Dim IDLocation As IDLocation = lv.Tag
-            Date1 = MaxDocumentSize(IDLocation.ID, IDLocation.Location)
-            FList.Add(IDLocation.ID, Date1)
+            Dim idl As IDLocation = lv.Tag
+            DocSize = MaxDocumentSize(idl.ID, idl.Location)
+            FList.Add(idl.ID, DocSize)
             ' Column 5 holds text such as "1.5MB", which becomes 1.5 MB in bytes, to compare with
             ' the free space. An empty or non-numeric value counts as 0.
-            Len = 0
+            FldSize = 0
             If lv.SubItems(5).Text.Replace("MB", "") = "" Then
-                Len = 0
+                FldSize = 0
             Else
-                Len = CDbl(lv.SubItems(5).Text.Replace("MB", "")) * 1048576
+                FldSize = CDbl(lv.SubItems(5).Text.Replace("MB", "")) * 1048576
             End If
-            VolSize += Len
-            If MaxDocSize < Date1 Then MaxDocSize = Date1
-            If MaxFldSize < Len Then MaxFldSize = Len
+            VolSize += FldSize
+            If MaxDocSize < DocSize Then MaxDocSize = DocSize
+            If MaxFldSize < FldSize Then MaxFldSize = FldSize
         Next
         lvFlds.EndUpdate()
 
