@@ -76,15 +76,15 @@ Public Class SearchForm
 
         If lvSelFildItem Is Nothing Then Exit Sub
 
-        Dim ColonSize As Int16 = 0, j As Int16
+        Dim ColumnLeft As Int16 = 0
 
         ' Column widths are summed left to right to find the clicked cell. With widths 192, 139
-        ' and 268, a click at X=200 gives Column 1 with ColonSize 192, and ColonSize becomes the
+        ' and 268, a click at X=200 gives Column 1 with ColumnLeft 192, and ColumnLeft becomes the
         ' editor's left edge. A click exactly on a border or right of the last column ends the
         ' loop with Column 3, which no Case below handles, so no editor opens.
         For Column = 0 To lvSelFildItem.SubItems.Count - 1
-            If e.X > ColonSize AndAlso e.X < ColonSize + lvFields.Columns(Column).Width Then Exit For
-            ColonSize = ColonSize + lvFields.Columns(Column).Width
+            If e.X > ColumnLeft AndAlso e.X < ColumnLeft + lvFields.Columns(Column).Width Then Exit For
+            ColumnLeft = ColumnLeft + lvFields.Columns(Column).Width
         Next
 
         Dim lastinput As ListValue
@@ -106,7 +106,7 @@ Public Class SearchForm
                 ' list view's larger 9.75 pt font.
                 cbFields.Parent = lvFields
                 cbFields.Font = f
-                cbFields.Left = ColonSize
+                cbFields.Left = ColumnLeft
                 cbFields.Top = lvSelFildItem.Bounds.Top
                 cbFields.Height = lvSelFildItem.Bounds.Height
                 cbFields.Width = lvFields.Columns(Column).Width
@@ -139,7 +139,7 @@ Public Class SearchForm
 
                     cbCond.Parent = lvFields
                     cbCond.Font = f
-                    cbCond.Left = ColonSize
+                    cbCond.Left = ColumnLeft
                     cbCond.Top = lvSelFildItem.Bounds.Top
                     cbCond.Height = lvSelFildItem.Bounds.Height
                     cbCond.Width = lvFields.Columns(Column).Width
@@ -161,7 +161,7 @@ Public Class SearchForm
                             tbValue.Visible = True
                             ' Char fields limit typing to the DefinedSize read in FillFields.
                             tbValue.MaxLength = lastinput.Size
-                            tbValue.Left = ColonSize
+                            tbValue.Left = ColumnLeft
                             tbValue.Top = lvSelFildItem.Bounds.Top
                             tbValue.Height = lvSelFildItem.Bounds.Height
                             tbValue.Width = lvFields.Columns(Column).Width
@@ -175,7 +175,7 @@ Public Class SearchForm
                             cbbValue.Parent = lvFields
                             cbbValue.Font = f
                             cbbValue.Visible = True
-                            cbbValue.Left = ColonSize
+                            cbbValue.Left = ColumnLeft
                             cbbValue.Top = lvSelFildItem.Bounds.Top
                             cbbValue.Height = lvSelFildItem.Bounds.Height
                             cbbValue.Width = lvFields.Columns(Column).Width
@@ -199,7 +199,7 @@ Public Class SearchForm
                             tbValue.Visible = True
                             ' Other types take the TextBox's default length, not a char field's.
                             tbValue.MaxLength = 32767
-                            tbValue.Left = ColonSize
+                            tbValue.Left = ColumnLeft
                             tbValue.Top = lvSelFildItem.Bounds.Top
                             tbValue.Height = lvSelFildItem.Bounds.Height
                             tbValue.Width = lvFields.Columns(Column).Width
@@ -394,7 +394,7 @@ Public Class SearchForm
         End Select
     End Function
 
-    Private Function Conv_Value(ByVal Val As String, ByVal Type As ADODB.DataTypeEnum) As Object
+    Private Function ConvParamValue(ByVal Val As String, ByVal Type As ADODB.DataTypeEnum) As Object
         Select Case Type
             Case ADODB.DataTypeEnum.adNumeric, ADODB.DataTypeEnum.adInteger
                 ' Converted to Decimal, so a fractional value such as "2.5" keeps its fraction.
@@ -413,7 +413,7 @@ Public Class SearchForm
 
     'Start search
     Private Sub btnSearch_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSearch.Click
-        Dim n As String = "", c As String, k As String, i As Int16, lv As ListValue, cmd As ADODB.Command = New ADODB.Command
+        Dim Conditions As String = "", Cond As String, Query As String, i As Int16, lv As ListValue, cmd As ADODB.Command = New ADODB.Command
 
         ' A value that passed the check but does not convert, such as "1-1" for a number, is
         ' shown by the Catch below.
@@ -427,46 +427,46 @@ Public Class SearchForm
 
                 ' The grid stores the condition's display name, not the ShortName from FillCond, so
                 ' the operator comes from GetCond. "Contains" maps to "like" here, not to "%".
-                c = GetCond(lvFields.Items(i).SubItems(1).Text)
+                Cond = GetCond(lvFields.Items(i).SubItems(1).Text)
 
-                If n <> String.Empty Then
-                    n &= " and "
+                If Conditions <> String.Empty Then
+                    Conditions &= " and "
                 End If
 
                 lv = CType(lvFields.Items(i).Tag, ListValue)
 
-                Select Case c
+                Select Case Cond
                     Case "="
-                        n &= " t." & lv.ShortName & " " & c & " ?"
+                        Conditions &= " t." & lv.ShortName & " " & Cond & " ?"
 
                         ' Each "?" and its parameter are appended in the same iteration, so the
                         ' positional order of parameters always matches the order of placeholders in
-                        ' n.
-                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, Conv_Value(lvFields.Items(i).SubItems(2).Text, lv.Type)))
+                        ' Conditions.
+                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, ConvParamValue(lvFields.Items(i).SubItems(2).Text, lv.Type)))
                     Case "like"
-                        n &= " t." & lv.ShortName & " " & c & " ?"
+                        Conditions &= " t." & lv.ShortName & " " & Cond & " ?"
 
-                        ' Conv_Value gets the value with a trailing "%" and the leading one is added
-                        ' here, so "abc" becomes "%abc%" for a contains match.
-                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, "%" & Conv_Value(lvFields.Items(i).SubItems(2).Text & "%", lv.Type)))
+                        ' ConvParamValue gets the value with a trailing "%" and the leading one is
+                        ' added here, so "abc" becomes "%abc%" for a contains match.
+                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, "%" & ConvParamValue(lvFields.Items(i).SubItems(2).Text & "%", lv.Type)))
                     Case ">"
-                        n &= " t." & lv.ShortName & " " & c & " ?"
+                        Conditions &= " t." & lv.ShortName & " " & Cond & " ?"
 
-                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, Conv_Value(lvFields.Items(i).SubItems(2).Text, lv.Type)))
+                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, ConvParamValue(lvFields.Items(i).SubItems(2).Text, lv.Type)))
                     Case "<"
-                        n &= " t." & lv.ShortName & " " & c & " ?"
+                        Conditions &= " t." & lv.ShortName & " " & Cond & " ?"
 
-                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, Conv_Value(lvFields.Items(i).SubItems(2).Text, lv.Type)))
+                        cmd.Parameters.Append(cmd.CreateParameter(CType(lv.ShortName, String), lv.Type, ADODB.ParameterDirectionEnum.adParamInput, lv.Size, ConvParamValue(lvFields.Items(i).SubItems(2).Text, lv.Type)))
                 End Select
             Next
 
             ' If no row holds a complete field, condition and value, nothing is sent to the parent and
             ' Result is not raised.
-            If n = String.Empty Then Exit Sub
+            If Conditions = String.Empty Then Exit Sub
 
             ' The join can return several t rows for one folder, and GROUP BY f.fld_id reduces the
             ' result to one row per folder.
-            k = "select f.location,f.descript,f.fld_id,f.visible_id,f.status,f.usr_ste_nm,f.createdate,f.Src_usr_nm from folder f," & cbTables.SelectedValue & " t where f.fld_id=t.fld_id and " & n & " GROUP BY f.fld_id"
+            Query = "select f.location,f.descript,f.fld_id,f.visible_id,f.status,f.usr_ste_nm,f.createdate,f.Src_usr_nm from folder f," & cbTables.SelectedValue & " t where f.fld_id=t.fld_id and " & Conditions & " GROUP BY f.fld_id"
 
             ' mvar_Par is typed Object, so FOrder is resolved at run time. The form passed to New must
             ' expose a writable FOrder, or the Catch below shows the member error and Result is not
@@ -474,7 +474,7 @@ Public Class SearchForm
             'nastavi connection
             cmd.ActiveConnection = g_ManagerApplication.DB_Connection
             'nastavi sql vo forme 
-            mvar_Par.FOrder = New FilterOrder(cmd, String.Empty, k)
+            mvar_Par.FOrder = New FilterOrder(cmd, String.Empty, Query)
 
             'nastavenie priznaku "SHOW File Size" pre listview
             RaiseEvent Result(Me, cbFldSize.Checked)
