@@ -268,7 +268,7 @@ Public Class SearchForm
         ' DBNull becomes an empty string; any other value is converted to a string and trimmed.
         If Val Is DBNull.Value Then Return String.Empty
 
-        Return Trim(Trim(CType(Val, String)))
+        Return Trim(CType(Val, String))
     End Function
 
     Private Sub FillCond(ByVal Type As ADODB.DataTypeEnum)
@@ -400,10 +400,7 @@ Public Class SearchForm
                 ' Converted to Decimal, so a fractional value such as "2.5" keeps its fraction.
                 Return CType(Val, Decimal)
             Case ADODB.DataTypeEnum.adDBDate, ADODB.DataTypeEnum.adDBTime, ADODB.DataTypeEnum.adDBTimeStamp
-                Dim d As Date
-
-                d = CType(Val, Date)
-                Return d
+                Return CType(Val, Date)
             Case ADODB.DataTypeEnum.adBoolean
                 Return CType(Val, Boolean)
             Case Else

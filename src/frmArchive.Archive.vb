@@ -400,8 +400,8 @@ Partial Public Class frmArchive
         ' Nothing, and Archive then returns False.
         If CreateTable(ArchiveInfo.cnArchive, ArchiveInfo.DBPath, "FOLDER") = False Then Return Nothing
         If CreateTable(ArchiveInfo.cnArchive, ArchiveInfo.DBPath, "XDOC") = False Then Return Nothing
-        If CreateVolInfo(CType(ArchiveInfo.cnArchive, ADODB.Connection), ArchiveInfo.ArchFullPath) = False Then Return Nothing
-        If CreateVolDat(CType(ArchiveInfo.cnArchive, ADODB.Connection), ArchiveInfo.ArchFullPath) = False Then Return Nothing
+        If CreateVolInfo(ArchiveInfo.cnArchive, ArchiveInfo.ArchFullPath) = False Then Return Nothing
+        If CreateVolDat(ArchiveInfo.cnArchive, ArchiveInfo.ArchFullPath) = False Then Return Nothing
 
         Return ArchiveInfo
     End Function

@@ -29,8 +29,8 @@ Partial Public Class frmArchive
             Rs.Fields("DESCRIPT").Value = Descript
             Rs.Fields("VOL_NAME").Value = ArchiveInfo.ArchiveVolName
             Rs.Fields("VOL_SET").Value = ArchiveInfo.ArchiveVolSetID
-            Rs.Fields("USR_NM").Value = CType(g_ManagerApplication.SecurityManager.User, SOUser).Usr_nm
-            Rs.Fields("USR_ID").Value = CType(g_ManagerApplication.SecurityManager.User, SOUser).Usr_id
+            Rs.Fields("USR_NM").Value = g_ManagerApplication.SecurityManager.User.Usr_nm
+            Rs.Fields("USR_ID").Value = g_ManagerApplication.SecurityManager.User.Usr_id
             Rs.Fields("DATE").Value = Arc_date
             ' TIME is kept as a 24-hour string, e.g. 2:05:09 PM becomes "14:05:09".
             Rs.Fields("TIME").Value = Arc_date.ToString("HH:mm:ss")
@@ -55,8 +55,8 @@ Partial Public Class frmArchive
             Rs.Fields("DESCRIPT").Value = Descript
             Rs.Fields("VOL_NAME").Value = ArchiveInfo.ArchiveVolName
             Rs.Fields("VOL_SET").Value = ArchiveInfo.ArchiveVolSetID
-            Rs.Fields("USR_NM").Value = CType(g_ManagerApplication.SecurityManager.User, SOUser).Usr_nm
-            Rs.Fields("USR_ID").Value = CType(g_ManagerApplication.SecurityManager.User, SOUser).Usr_id
+            Rs.Fields("USR_NM").Value = g_ManagerApplication.SecurityManager.User.Usr_nm
+            Rs.Fields("USR_ID").Value = g_ManagerApplication.SecurityManager.User.Usr_id
             Rs.Fields("DATE").Value = Arc_date
             Rs.Fields("TIME").Value = Arc_date.ToString("HH:mm:ss")
             Rs.Update()

@@ -88,7 +88,7 @@ Partial Public Class frmArchive
         Dim PathTo As String = ""
         Dim cmData As New ADODB.Command
         Dim Fld As ADODB.Field
-        Dim rsTabeData, rsData As ADODB.Recordset
+        Dim rsData As ADODB.Recordset
         Dim rsData2 As ADODB.Recordset = Nothing
         Dim RecCount As Integer
         Dim DBTo As New ADODB.Connection

@@ -532,8 +532,8 @@ Partial Public Class frmArchive
             While Not rs.EOF
                 VolLocation = ""
                 Log = ""
-                tnVol = tvVols.Nodes.Add(rs.Fields("VOL_ID").Value.ToString.Trim, StrNull(rs.Fields("DESCRIPT").Value.ToString.Trim) & ", " & StrNull(rs.Fields("VOL_NAME").Value.ToString.Trim) & ", " & StrNull(rs.Fields("VOL_SET").Value.ToString.Trim))
-                VolLocation = StrNull(rs.Fields("LOCATION").Value.ToString.Trim)
+                tnVol = tvVols.Nodes.Add(rs.Fields("VOL_ID").Value.ToString.Trim, StrNull(rs.Fields("DESCRIPT").Value) & ", " & StrNull(rs.Fields("VOL_NAME").Value) & ", " & StrNull(rs.Fields("VOL_SET").Value))
+                VolLocation = StrNull(rs.Fields("LOCATION").Value)
                 ' Log is a file name only; it is resolved under DocPath & "logs\" below.
                 Log = StrNull(rs.Fields("LOGPATH").Value)
                 tnVol.Tag = New IDLocation(CType(rs.Fields("VOL_ID").Value, String), VolLocation)
@@ -581,7 +581,7 @@ Partial Public Class frmArchive
     ''' FoxPro free-table directory. Deleted=Yes hides deleted records and Exclusive=No leaves the
     ''' tables shareable.
     ''' </summary>
-    Private Function ShowVolList(ByVal Path As String) As Boolean
+    Private Sub ShowVolList(ByVal Path As String)
         Dim Cmd As New ADODB.CommandClass, Rs As Recordset, cn As ADODB.Connection, trn As TreeNode
         Try
 
@@ -606,7 +606,7 @@ Partial Public Class frmArchive
         Catch ex As Exception
 
         End Try
-    End Function
+    End Sub
 
     Private Sub ShowVolFldList(ByVal idl As IDLocation, ByVal VType As String)
         Dim cmd As New ADODB.CommandClass, rs As Recordset

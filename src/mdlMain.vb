@@ -128,9 +128,7 @@ Module mdlMain
         If Val Is System.DBNull.Value Then
             Return ""
         Else
-            Dim str As String
-            str = CStr(Val)
-            Return str.Trim
+            Return CStr(Val).Trim
         End If
     End Function
 
