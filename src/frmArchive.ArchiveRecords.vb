@@ -10,7 +10,7 @@ Partial Public Class frmArchive
     Inherits System.Windows.Forms.Form
 #Region "Accumulative Archive"
 
-#Region "String Object Manipulation"
+#Region "Archive Records"
     Public Function ArcVolRecord(ByVal ArchiveInfo As ArchiveInfo, ByVal Descript As String, ByVal LogName As String) As Boolean
         Dim cnVolume As ADODB.Connection = Nothing
         Try

@@ -82,7 +82,7 @@ Partial Public Class frmArchive
 
     End Sub
 #End Region
-#Region "SECTION TWO: CopyTable"
+#Region "CopyTable"
     Private Function CopyCTriageDoc(ByVal Action As String, ByVal ArchivePath As String, ByVal FLD_ID As String, ByVal DOC_ID As String, ByRef Log As RichTextBox) As Boolean
         Dim PathFrom As String = ""
         Dim PathTo As String = ""
@@ -295,7 +295,7 @@ Partial Public Class frmArchive
     End Function
 
 #End Region
-#Region "SECTION FOUR: DELETE"
+#Region "DELETE"
     Public Function DeleteTriage(ByVal FLD_ID As String, ByVal DOC_ID As String, ByRef Log As RichTextBox) As Boolean
         Dim cmData As New ADODB.Command
         Dim DBtoDB As New ADODB.Connection
