@@ -17,8 +17,8 @@ Public Class frmWarning
             mvar_Location = Value
             If IO.Directory.Exists(mvar_Location) Then
                 Dim DI As New IO.DirectoryInfo(mvar_Location)
-                Dim DI1 As New IO.DriveInfo(DI.Root.Name)
-                FreeSpace = DI1.AvailableFreeSpace
+                Dim Drive As New IO.DriveInfo(DI.Root.Name)
+                FreeSpace = Drive.AvailableFreeSpace
                 ' OK is hidden, not just disabled, when the selected folders total more than the
                 ' destination drive's free space. A missing folder leaves the previous state
                 ' unchanged.

@@ -188,8 +188,8 @@ Module mdlMain
     Public Function GetDirectorySize(ByVal DirPath As String) As Long
         Dim TotalSize As Long = 0
         Try
-            For Each [oF] As System.IO.FileInfo In New System.IO.DirectoryInfo(DirPath).GetFiles
-                TotalSize += [oF].Length
+            For Each oFile As System.IO.FileInfo In New System.IO.DirectoryInfo(DirPath).GetFiles
+                TotalSize += oFile.Length
             Next
             For Each oDir As System.IO.DirectoryInfo In New System.IO.DirectoryInfo(DirPath).GetDirectories
                 TotalSize += GetDirectorySize(oDir.FullName)
